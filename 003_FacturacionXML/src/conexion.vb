@@ -1,0 +1,32 @@
+Option Strict Off
+Option Explicit On
+
+Module conexion
+
+    Public strConexion As String
+
+    ''' <summary>
+    ''' On failure it shows the error and returns Nothing.
+    ''' </summary>
+    Public Function Abrir_Conexion() As ADODB.Connection
+        On Error GoTo L0
+        Dim Conn As ADODB.Connection
+
+        Conn = New ADODB.Connection
+
+        With Conn
+            .ConnectionTimeout = 120
+            ' adUseClient: recordsets use client-side cursors.
+            .CursorLocation = 3
+
+            .Open(strConexion)
+        End With
+
+        Abrir_Conexion = Conn
+        Conn = Nothing
+        Exit Function
+L0:
+        MsgBox(Err.Description)
+        Exit Function
+    End Function
+End Module
