@@ -1,0 +1,29 @@
+#!/usr/bin/env bash
+# Compila la solución, arranca los sustitutos de stubs/ que piden las pruebas y corre cada
+# proyecto de pruebas con mono; termina con la línea "N passed, N failed".
+set -u
+cd "$(dirname "$0")/.."
+export MONO_IOMAP=all
+dotnet build Braravan.sln -nologo -v q || exit 1
+RUNNER=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
+TMP=$(mktemp -d)
+pids=()
+detener() { for p in "${pids[@]}"; do kill "$p" 2>/dev/null; done; }
+trap detener EXIT
+passed=0; failed=0; rc=0
+for dll in tests/*/bin/Debug/net48/Pruebas*.dll; do
+  name=$(basename "$dll" .dll)
+  [ "$(basename "$(dirname "$(dirname "$(dirname "$(dirname "$dll")")")")")" = "$name" ] || continue
+  xvfb-run -a mono "$RUNNER" "$dll" -parallel none > "$TMP/$name.log" 2>&1 || rc=1
+  cat "$TMP/$name.log"
+  line=$(grep -E "^ +$name +Total:" "$TMP/$name.log" | tail -1)
+  if [ -z "$line" ]; then rc=1; failed=$((failed + 1)); continue; fi
+  total=$(echo "$line" | sed -E 's/.*Total: ([0-9]+).*/\1/')
+  errs=$(echo "$line" | sed -E 's/.*Errors: ([0-9]+).*/\1/')
+  fails=$(echo "$line" | sed -E 's/.*Failed: ([0-9]+).*/\1/')
+  skips=$(echo "$line" | sed -E 's/.*Skipped: ([0-9]+).*/\1/')
+  passed=$((passed + total - fails - skips))
+  failed=$((failed + fails + errs))
+done
+echo "$passed passed, $failed failed"
+[ "$failed" -eq 0 ] && [ "$rc" -eq 0 ]
