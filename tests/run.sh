@@ -10,6 +10,10 @@ TMP=$(mktemp -d)
 pids=()
 detener() { for p in "${pids[@]}"; do kill "$p" 2>/dev/null; done; }
 trap detener EXIT
+# Sustituto de SQL Server en 127.0.0.1,1433 con sus datos en una carpeta temporal.
+mono stubs/SqlServer/bin/Debug/net48/SqlServer.exe 1433 "$TMP/sqlserver" > "$TMP/sqlserver.log" 2>&1 &
+pids+=($!)
+sleep 1
 passed=0; failed=0; rc=0
 for dll in tests/*/bin/Debug/net48/Pruebas*.dll; do
   name=$(basename "$dll" .dll)

@@ -109,6 +109,7 @@ namespace BasedeDatos
                 conn = new SqlConnection(strConnexion);
                 conn.Open();
                 adapter = new SqlDataAdapter(query, strConnexion);
+                new SqlCommandBuilder(adapter);
                 adapter.Update(Actualizacion, namedataset);
                 return true;
             }

@@ -1,0 +1,60 @@
+using System.Data;
+using BasedeDatos;
+using Xunit;
+
+namespace PruebasCSharp
+{
+    public class SqlServerPruebas
+    {
+        readonly SqlServer sql = new SqlServer();
+        readonly string cn = Servidor.Conexion("basededatos");
+
+        [Fact]
+        public void ConsultasYCambios()
+        {
+            Assert.True(sql.ExecuteQuerySet("CREATE TABLE Cliente (id INT NOT NULL, nombre VARCHAR(50), PRIMARY KEY(id)); INSERT INTO Cliente VALUES (1, N'Ana'); INSERT INTO Cliente VALUES (2, 'Luis')", cn));
+            DataSet ds = sql.ExecuteQueryGet("SELECT id, nombre FROM dbo.Cliente ORDER BY id", cn);
+            Assert.Equal(2, ds.Tables[0].Rows.Count);
+            Assert.Equal("Luis", ds.Tables[0].Rows[1]["nombre"]);
+            Assert.Equal("Clientes", sql.ExecuteQueryGet("SELECT * FROM Cliente", cn, "Clientes").Tables["Clientes"].TableName);
+            Assert.Equal("2", sql.ExecuteQueryGetString("SELECT COUNT(*) FROM Cliente", cn));
+            using (var rd = sql.ExecuteQueryGetReader("SELECT nombre FROM Cliente WHERE id = 1", cn))
+            {
+                Assert.True(rd.Read());
+                Assert.Equal("Ana", rd.GetString(0));
+            }
+        }
+
+        [Fact]
+        public void ErroresDevuelvenElValorDeFalla()
+        {
+            Assert.False(sql.ExecuteQuerySet("INSERT INTO NoExiste VALUES (1)", cn));
+            Assert.Empty(sql.ExecuteQueryGet("SELECT * FROM NoExiste", cn).Tables);
+            Assert.Null(sql.ExecuteQueryGetString("SELECT * FROM NoExiste", cn));
+            Assert.Null(sql.ExecuteQueryGetReader("SELECT * FROM NoExiste", cn));
+            Assert.False(sql.ExecuteStoreProcedure("", "NoExiste", cn));
+        }
+
+        [Fact]
+        public void DataSetModificadoSeGuarda()
+        {
+            sql.ExecuteQuerySet("CREATE TABLE Producto (id INT NOT NULL, precio DECIMAL(12,2), PRIMARY KEY(id)); INSERT INTO Producto VALUES (1, 10.5)", cn);
+            DataSet ds = sql.ExecuteQueryGet("SELECT * FROM Producto", cn, "Producto");
+            ds.Tables["Producto"].Rows[0]["precio"] = 12.75m;
+            DataRow nueva = ds.Tables["Producto"].NewRow();
+            nueva["id"] = 2; nueva["precio"] = 3m;
+            ds.Tables["Producto"].Rows.Add(nueva);
+
+            Assert.True(sql.ExecuteQueryUpdate("SELECT * FROM Producto", cn, "Producto", ds));
+            Assert.Equal("15.75", sql.ExecuteQueryGetString("SELECT SUM(precio) FROM Producto", cn));
+        }
+
+        [Fact]
+        public void ProcedimientoDevuelveUno()
+        {
+            sql.ExecuteQuerySet("CREATE PROCEDURE dbo.Uno @valor int AS RETURN @valor", cn);
+            Assert.True(sql.ExecuteStoreProcedure("@valor = 1", "Uno", cn));
+            Assert.False(sql.ExecuteStoreProcedure("0", "Uno", cn));
+        }
+    }
+}
