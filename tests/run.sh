@@ -13,6 +13,9 @@ trap detener EXIT
 # Sustituto de SQL Server en 127.0.0.1,1433 con sus datos en una carpeta temporal.
 mono stubs/SqlServer/bin/Debug/net48/SqlServer.exe 1433 "$TMP/sqlserver" > "$TMP/sqlserver.log" 2>&1 &
 pids+=($!)
+# Sustituto del servidor de licencias (siempre rechaza) en 127.0.0.1:8095.
+mono stubs/ServidorLicencias/bin/Debug/net48/ServidorLicencias.exe 8095 > "$TMP/licencias.log" 2>&1 &
+pids+=($!)
 sleep 1
 passed=0; failed=0; rc=0
 for dll in tests/*/bin/Debug/net48/Pruebas*.dll; do
