@@ -14,9 +14,9 @@ Public Class Form1
 
         ' The same server appears twice, in SqlClient syntax here and in OLE DB syntax with a
         ' Provider next, and GeneraXML receives both.
-        strCadenaConexionDB = "Data Source= 203.0.113.10\INSTANCIA;Initial Catalog=SAS;Persist Security Info=True;User ID='SAF';Connect Timeout=100;Encrypt=False;TrustServerCertificate=False;User Instance=False; Password='<password>'"
-        strCadenaConexion = "Provider=SQLOLEDB.1;Password=<password>;Persist Security Info=False;User ID=SAF;Initial Catalog=SAS;Data Source=203.0.113.10\INSTANCIA"
-        Dim strTimbrado As String = objFacturaElectronica.GeneraXML("12", strCadenaConexion, "C:\Users\Usuario\Desktop\Documents\Visual Studio 2008\SAF\SAF\bin\Debug\NUEVOSAT\cadenaoriginal_3_2.xml", "D", 1, 30, False, 1314, strCadenaConexionDB, XMLini)
+        strCadenaConexionDB = My.Settings.sasConnectionString
+        strCadenaConexion = "Provider=SQLOLEDB.1;" & My.Settings.sasConnectionString
+        Dim strTimbrado As String = objFacturaElectronica.GeneraXML("12", strCadenaConexion, xslt, "D", 1, 30, False, 1314, strCadenaConexionDB, XMLini)
         MessageBox.Show(strTimbrado)
         ' Works on the string GeneraXML returned, so it must follow that call.
         cadenaori = objFacturaElectronica.GetCadenaOriginal(strTimbrado, xslt)
@@ -25,7 +25,7 @@ Public Class Form1
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
-        Dim URL As String = "SUCCESS: http://cliente.example/admin/cache/weboutput9864bb3c81e3c685a6412bfb71a4c179.xml"
+        Dim URL As String = "SUCCESS: " & My.Settings.ServidorCachePAC & "/admin/cache/weboutput9864bb3c81e3c685a6412bfb71a4c179.xml"
         ' The text carries a SUCCESS: prefix that has to be removed before it can be used as a
         ' URL.
         URL = Replace(URL, "SUCCESS: ", "")
@@ -42,15 +42,15 @@ Public Class Form1
         Dim Resultado As String
 
         Dim objFacturaElectronica As New clsFacturaElectronica
-        Dim strCadena As String = ("Password=<password>;Persist Security Info=False;User ID=SAF;Initial Catalog=SAS;Data Source=203.0.113.10\INSTANCIA")
+        Dim strCadena As String = My.Settings.sasConnectionString
         Resultado = objFacturaElectronica.CancelarSellado(strCadena, "A", "473", "25")
 
     End Sub
 
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
         Dim objFacturaElectronica As New clsFacturaElectronica
-        Dim strURL As String = "https://www.factura360.com/admin/cache/weboutput741058a5bdf23ba5f77ccf212059cd53.xml"
-        Dim strCadenaConexionDB As String = ("Password=<password>;Persist Security Info=False;User ID=SAF;Initial Catalog=SAS;Data Source=203.0.113.10\INSTANCIA")
+        Dim strURL As String = My.Settings.ServidorCachePAC & "/admin/cache/weboutput741058a5bdf23ba5f77ccf212059cd53.xml"
+        Dim strCadenaConexionDB As String = My.Settings.sasConnectionString
         Dim strXSLTPath As String = Application.ExecutablePath.Replace("SelladoPAC.EXE", "cadenaoriginal_3_2.xslt")
         ' Removing the executable name leaves the folder with its trailing backslash, so
         ' C:\App\SelladoPAC.EXE becomes C:\App\.

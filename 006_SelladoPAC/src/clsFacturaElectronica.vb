@@ -86,7 +86,7 @@ Public Class clsFacturaElectronica
         Dim ContraseñaPAC As String = db.CancelarCFDI.Rows(0)("ContraseñaPAC").ToString.TrimEnd
 
         Dim service As New invoice_webserviceService
-        service.Url = "https://www.factura360.com/admin/webService.php?wsdl&module=invoice"
+        service.Url = My.Settings.URLPAC
         Dim login As New LoginObject
         login.soapusername = UsuarioPAC
         login.soappassword = ContraseñaPAC
@@ -181,7 +181,7 @@ Public Class clsFacturaElectronica
         Dim xml2 As String = xml.getXML()
 
         Dim service As New invoice_webserviceService
-        service.Url = "https://www.factura360.com/admin/webService.php?wsdl&module=invoice"
+        service.Url = My.Settings.URLPAC
         Dim login As New LoginObject
         login.soapusername = UsuarioPAC
         login.soappassword = ContraseñaPAC

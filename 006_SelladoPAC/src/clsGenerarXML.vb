@@ -86,6 +86,15 @@ ErrorCreaComp:
         ErrorAdd("Error en los Datos del Comprobante")
     End Sub
 
+    ''' <summary>
+    ''' Crea el nodo raíz como CrearNodoComprobante y le escribe la versión dada. Sin datos (Nothing)
+    ''' se registra el error de datos del comprobante.
+    ''' </summary>
+    Sub CrearNodoComprobantexVersion(ByRef DNodos As clsNNodos, ByVal version As Double)
+        CrearNodoComprobante(If(DNodos, New clsNNodos))
+        CType(ComprobanteXML, IXMLDOMElement).setAttribute("version", version.ToString(Globalization.CultureInfo.InvariantCulture))
+    End Sub
+
     Sub CrearNodoExtra(ByRef Nodos As clsArrayNodos)
         On Error GoTo ErrorCreaComp
         'Creamos un nodo
@@ -274,15 +283,15 @@ Err_nodoconceptos:
         'Sin embargo solo se usa para validar si se imprime el nodo retenciones
         '(ya que no se encontro la forma de crear todos los elementos del nodo en Addenda)
         For i = 1 To ImpuestosNodos.UBoundNodos
-            ' Names are matched exactly, and entries with any other name are ignored.
-            If ImpuestosNodos.getnombrNodo(i) = "cfdi:Traslado" Then
+            ' Names are matched with or without the cfdi: prefix, and entries with any other name are ignored.
+            If Replace(ImpuestosNodos.getnombrNodo(i), "cfdi:", "") = "Traslado" Then
                 NodoTraslado = CrearNodo("cfdi:Traslado")
                 DNodos = ImpuestosNodos.getNodos(i)
                 CrearAtributos(NodoTraslado, DNodos)
                 NodoTraslados.appendChild(NodoTraslado)
                 NodoTraslado = Nothing
                 impT = impT + SumarAtributos(DNodos, "importe")
-            ElseIf ImpuestosNodos.getnombrNodo(i) = "cfdi:Retencion" Then
+            ElseIf Replace(ImpuestosNodos.getnombrNodo(i), "cfdi:", "") = "Retencion" Then
                 NodoRetencion = CrearNodo("cfdi:Retencion")
                 DNodos = ImpuestosNodos.getNodos(i)
                 CrearAtributos(NodoRetencion, DNodos)

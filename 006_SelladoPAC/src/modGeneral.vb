@@ -1,4 +1,4 @@
-Imports SelladoPAC.LoginObjetc
+Imports SelladoPAC.LoginObject
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 
@@ -16,7 +16,7 @@ Module modGeneral
     Public pwd As String
     Public RFC As String
 
-    Public LoginCredential As New LoginObjetc()
+    Public LoginCredential As New LoginObject()
     Public Const URLOficial = "https://www.factura360.com/admin/webService.php?wsdl&module=invoice"
     Public Const URLPrueba = "http://kane.factura360.com/admin/webService.php?wsdl&module=invoice"
 

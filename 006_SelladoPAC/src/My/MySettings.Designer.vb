@@ -20,12 +20,29 @@ Namespace My
         
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("Data Source=203.0.113.15\SQLEXPRESS;Initial Catalog=sas;Persist Security Info=True;Use"& _ 
-            "r ID=usuario"),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("Data Source=127.0.0.1,1433;Initial Catalog=SAS;Persist Security Info=True;User ID=SAF;Password=SAF"),  _
          Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.ConnectionString)>  _
         Public ReadOnly Property sasConnectionString() As String
             Get
                 Return CType(Me("sasConnectionString"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8096/admin/webService.php?wsdl&module=invoice")>  _
+        Public ReadOnly Property URLPAC() As String
+            Get
+                Return CType(Me("URLPAC"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8096")>  _
+        Public ReadOnly Property ServidorCachePAC() As String
+            Get
+                Return CType(Me("ServidorCachePAC"),String)
             End Get
         End Property
     End Class
