@@ -1,6 +1,6 @@
 ' Sustituto de ADO (COM ADODB): Connection, Recordset, Fields y Field con los miembros que usan 003 y 006.
 ' Pasa el trabajo a System.Data.SqlClient: la cadena OLE DB "Provider=SQLOLEDB.1;…" se abre sin su
-' Provider y el Recordset lee todas las filas de la consulta al abrirse.
+' Provider y el Recordset lee todas las filas de la consulta al abrirse, con los nombres de columna tal cual.
 Imports System.Data.SqlClient
 
 Namespace ADODB
@@ -90,14 +90,26 @@ Namespace ADODB
     End Class
 
     Public Class Recordset
-        Private _tabla As DataTable
+        Private _nombres As String()
+        Private _filas As List(Of Object())
         Private _fila As Integer
 
         Public Sub Open(ByVal Source As Object, ByVal ActiveConnection As Connection, Optional ByVal CursorType As CursorTypeEnum = CursorTypeEnum.adOpenForwardOnly, Optional ByVal LockType As LockTypeEnum = LockTypeEnum.adLockReadOnly)
-            _tabla = New DataTable()
+            _filas = New List(Of Object())
             Using cn As New SqlConnection(ActiveConnection.CadenaSql)
-                Using adaptador As New SqlDataAdapter(CStr(Source), cn)
-                    adaptador.Fill(_tabla)
+                cn.Open()
+                Using comando As New SqlCommand(CStr(Source), cn)
+                    Using lector As SqlDataReader = comando.ExecuteReader()
+                        ReDim _nombres(lector.FieldCount - 1)
+                        For i As Integer = 0 To lector.FieldCount - 1
+                            _nombres(i) = lector.GetName(i)
+                        Next
+                        While lector.Read()
+                            Dim valores(lector.FieldCount - 1) As Object
+                            lector.GetValues(valores)
+                            _filas.Add(valores)
+                        End While
+                    End Using
                 End Using
             End Using
             _fila = 0
@@ -105,15 +117,15 @@ Namespace ADODB
 
         Public ReadOnly Property EOF() As Boolean
             Get
-                Return _tabla Is Nothing OrElse _fila >= _tabla.Rows.Count
+                Return _filas Is Nothing OrElse _fila >= _filas.Count
             End Get
         End Property
 
         Public ReadOnly Property Fields() As Fields
             Get
                 Dim campos As New Fields()
-                For Each columna As DataColumn In _tabla.Columns
-                    campos.Agregar(New Field(columna.ColumnName, If(EOF, Nothing, _tabla.Rows(_fila)(columna))))
+                For i As Integer = 0 To _nombres.Length - 1
+                    campos.Agregar(New Field(_nombres(i), If(EOF, Nothing, _filas(_fila)(i))))
                 Next
                 Return campos
             End Get
@@ -124,7 +136,7 @@ Namespace ADODB
         End Sub
 
         Public Sub Close()
-            _tabla = Nothing
+            _filas = Nothing
         End Sub
     End Class
 

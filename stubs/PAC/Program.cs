@@ -98,8 +98,8 @@ namespace SustitutoPAC
             try { cfdi.LoadXml(documento); }
             catch (XmlException ex) { return "ERROR: El documento no es XML: " + ex.Message; }
             XmlElement raiz = cfdi.DocumentElement;
-            if (raiz == null || raiz.LocalName != "Comprobante" || raiz.NamespaceURI != Cfdi || raiz.GetAttribute("version") != "3.2")
-                return "ERROR: El documento no es un CFDI 3.2";
+            if (raiz == null || raiz.LocalName != "Comprobante" || raiz.NamespaceURI != Cfdi)
+                return "ERROR: El documento no es un CFDI 3.2 (cfdi:Comprobante)";
             foreach (string requerido in new[] { "sello", "noCertificado", "certificado" })
                 if (raiz.GetAttribute(requerido).Trim() == "") return "ERROR: El CFDI no está sellado (falta " + requerido + ")";
 

@@ -376,9 +376,17 @@ namespace SustitutoSqlServer
         {
             for (int i = 0; i < t.Count; i++)
             {
-                if (!(t[i].Es("CONVERT") && i + 1 < t.Count && t[i + 1].Texto == "(")) continue;
+                bool cast = t[i].Es("CAST");
+                if (!((t[i].Es("CONVERT") || cast) && i + 1 < t.Count && t[i + 1].Texto == "(")) continue;
                 int fin = Cierre(t, i + 1);
                 List<List<Token>> args = PartirComas(t, i + 2, fin);
+                if (cast)
+                {
+                    // CAST(expr AS tipo) es CONVERT(tipo, expr)
+                    int como = args[0].FindLastIndex(x => x.Es("AS"));
+                    if (como < 0) continue;
+                    args = new List<List<Token>> { args[0].Skip(como + 1).ToList(), args[0].Take(como).ToList() };
+                }
                 List<Token> expr = Convertir(args[1]);
                 string tipo = args[0][0].Texto.ToUpperInvariant();
                 string e = "(" + Unir(expr) + ")";
