@@ -89,8 +89,8 @@ Public Class SelladoPACPruebas
         Assert.True(File.Exists(ruta))
     End Sub
 
-    <Fact>
-    Public Sub ReciboConRetenciones()
+    ''' <summary>Un recibo con un servicio que retiene IVA (10.6667%) e ISR (10%) y traslada IVA 16%.</summary>
+    Friend Shared Sub DatosDeRecibo(ByVal sas As Sas)
         sas.Ejecutar("INSERT INTO TBL_CERTIFICADO VALUES (1, @cer, @pwd, '', '', @key);" &
                      "INSERT INTO TBL_FACT_TIPODOCTO VALUES (1, 1, 1); INSERT INTO TBL_FACT_CAJA VALUES (1, 0);" &
                      "INSERT INTO TBL_FACT_MATRIZ VALUES (1, 'AAA010101AAA', 'EMISORA', '', '', '', 'REFORMA', '10', '', 'CENTRO', 'OAXACA', 'OAXACA DE JUAREZ', 'OAXACA', 'MEXICO', '68000');" &
@@ -99,6 +99,11 @@ Public Class SelladoPACPruebas
                      "INSERT INTO TBL_RECIBO VALUES (900, 'R', 15, '2024-04-01 09:00:00', '777', '2024', 0, 1000, 0, 1160, 1, 1, 7, '');" &
                      "INSERT INTO TBL_RECIBO_DETALLEREC VALUES (900, 1, 1000, '16')",
                      "@cer", sas.RutaCer, "@key", sas.RutaKey, "@pwd", Sas.Contrasena)
+    End Sub
+
+    <Fact>
+    Public Sub ReciboConRetenciones()
+        DatosDeRecibo(sas)
 
         Dim xml As String = New clsReciboElectronico().GeneraXML(900, sas.ConexionADO, xslt, Path.Combine(sas.Carpeta, "recibo.xml"))
 
