@@ -19,6 +19,9 @@ pids+=($!)
 # Sustituto del PAC (timbrado y caché) en 127.0.0.1:8096.
 mono stubs/PAC/bin/Debug/net48/PAC.exe 8096 "$TMP/pac" > "$TMP/pac.log" 2>&1 &
 pids+=($!)
+# Sustituto del servicio SelloDigitalCFDI en 127.0.0.1:8097.
+mono stubs/SelloDigitalCFDI/bin/Debug/net48/SelloDigitalCFDI.exe 8097 "$TMP/cfdi" > "$TMP/cfdi.log" 2>&1 &
+pids+=($!)
 sleep 1
 passed=0; failed=0; rc=0
 for dll in tests/*/bin/Debug/net48/Pruebas*.dll; do

@@ -60,9 +60,9 @@ Public Class clsGenerar
             MessageBox.Show("Por algun motivo la factura que desea realizar no tiene registrado su impuesto correspondiente", "SAF", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return ""
         End If
-        ' The other service calls use whatever Url the proxy holds when they run. They reach this
-        ' endpoint once GeneraXML has run on this instance.
-        selloService.Url = "http://cfdi-sello.example:8080/CFDI_SELLO32/services/SelloDigitalCFDI?wsdl"
+        ' The other service calls use whatever Url the proxy holds when they run: the configured
+        ' endpoint, the same one set here.
+        selloService.Url = My.Settings.FacturacionElectronicaNueva_FacturacionElectronica_SelloDigitalCFDIService
         Dim xmlGenerado = selloService.generarCFDI(cws, codigo)
         Return xmlGenerado
 

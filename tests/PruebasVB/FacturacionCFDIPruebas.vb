@@ -1,0 +1,53 @@
+Imports FacturacionCFDI
+
+''' <summary>009: el CFDI que genera el servicio de timbrado (su sustituto, que arranca tests/run.sh) con los datos de la factura.</summary>
+Public Class FacturacionCFDIPruebas
+    Implements IDisposable
+    Private ReadOnly sas As New Sas()
+    Private ReadOnly avisos As New Avisos()
+    Private ReadOnly xslt As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "cadenaoriginal_3_2.xslt")
+    ' Una serie propia por prueba, porque el servicio guarda los CFDI por serie y folio.
+    Private ReadOnly serie As String = "S" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper()
+
+    Public Sub New()
+        sas.Ejecutar("UPDATE ORDEN_TRABAJO_FACTURACION SET SERIE = @s WHERE ORDEN = 500; INSERT INTO CFDI VALUES (@s, '30001000000200001424')", "@s", serie)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        avisos.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub GeneraXMLEnviaLosDatosDeLaFacturaYBajaLosFolios()
+        Dim cfdi As New clsGenerar()
+        Dim antes As Integer = cfdi.ObtenerFoliosRestantes(serie, "CLIENTE1")
+
+        Dim xml As String = cfdi.GeneraXML(12, sas.Conexion, xslt, serie, "1", "30", False, "CLIENTE1")
+
+        Assert.Empty(avisos.Mensajes)
+        Assert.Contains("serie=""" & serie & """ folio=""12""", xml)
+        Assert.Contains("<cfdi:Emisor rfc=""AAA010101AAA"" nombre=""EMISORA DE PRUEBA SA"">", xml)
+        Assert.Contains("<cfdi:Receptor rfc=""BBB020202BBB"" nombre=""CLIENTE UNO SA"">", xml)
+        Assert.Contains("descripcion=""PUBLICACION DE EDICTO"" valorUnitario=""1000"" importe=""1000""", xml)
+        Assert.Contains("<cfdi:Traslado impuesto=""IVA"" tasa=""16"" importe=""160"" />", xml)
+        Assert.Contains("tfd:TimbreFiscalDigital", xml)
+        Assert.Equal(antes - 1, cfdi.ObtenerFoliosRestantes(serie, "CLIENTE1"))
+        Assert.Equal(xml, cfdi.GetXML(serie, "12", "CLIENTE1"))
+        Assert.StartsWith("||3.2|", cfdi.GetCadenaOriginal(xml, xslt))
+    End Sub
+
+    <Fact>
+    Public Sub CancelarYVerificarSegunLoQueGuardaElServicio()
+        Dim cfdi As New clsGenerar()
+        Dim doc As New Xml.XmlDocument()
+        doc.LoadXml(cfdi.GeneraXML(12, sas.Conexion, xslt, serie, "1", "30", False, "CLIENTE1"))
+        Dim uuid As String = CType(doc.GetElementsByTagName("tfd:TimbreFiscalDigital")(0), Xml.XmlElement).GetAttribute("UUID")
+
+        Assert.Equal(1, cfdi.VerificaCFDI(uuid, "CLIENTE1"))
+        Assert.Equal(0, cfdi.CancelarFactura(serie, "99", "CLIENTE1"))
+        Assert.Equal(1, cfdi.CancelarFactura(serie, "12", "CLIENTE1"))
+        Assert.Equal(2, cfdi.VerificaCFDI(uuid, "CLIENTE1"))
+        Assert.Equal(2, cfdi.CancelarFactura(serie, "12", "CLIENTE1"))
+        Assert.Equal(0, cfdi.VerificaCFDI(Guid.NewGuid().ToString(), "CLIENTE1"))
+    End Sub
+End Class
