@@ -1,0 +1,4 @@
+Imports System.Runtime.CompilerServices
+
+' Las pruebas manejan los controles de Form1 (Friend) como lo haría el usuario.
+<Assembly: InternalsVisibleTo("PruebasVB")>
