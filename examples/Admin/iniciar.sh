@@ -1,0 +1,14 @@
+#!/usr/bin/env bash
+# Arranca el sustituto de SQL Server (127.0.0.1,1433, datos en la carpeta dada) y Admin en la pantalla actual.
+# En un servidor vacío LoginAdmin crea la base Administrador y el usuario Administrador (contraseña
+# Administrador). Uso: bash examples/Admin/iniciar.sh [carpeta de datos=/tmp/admin]
+set -eu
+cd "$(dirname "$0")/../.."
+D=${1:-/tmp/admin}
+mkdir -p "$D"
+export MONO_IOMAP=all
+mono stubs/SqlServer/bin/Debug/net48/SqlServer.exe 1433 "$D" > "$D/sqlserver.log" 2>&1 &
+SQL=$!
+trap 'kill $SQL' EXIT
+sleep 1
+mono 007_Admin/src/bin/Debug/net48/Admin.exe
