@@ -22,7 +22,10 @@ pids+=($!)
 # Sustituto del servicio SelloDigitalCFDI en 127.0.0.1:8097.
 mono stubs/SelloDigitalCFDI/bin/Debug/net48/SelloDigitalCFDI.exe 8097 "$TMP/cfdi" > "$TMP/cfdi.log" 2>&1 &
 pids+=($!)
-sleep 1
+# Espera a que los cuatro sustitutos escuchen.
+for puerto in 1433 8095 8096 8097; do
+  for _ in $(seq 1 100); do (echo > /dev/tcp/127.0.0.1/$puerto) 2>/dev/null && break; sleep 0.2; done
+done
 passed=0; failed=0; rc=0
 for dll in tests/*/bin/Debug/net48/Pruebas*.dll; do
   name=$(basename "$dll" .dll)
