@@ -143,10 +143,11 @@ namespace SustitutoSqlServer
             Enviar(m);
         }
 
-        static string Ucs2(byte[] d, int inicio, int offset, int largo)
+        // Texto UCS-2 de LOGIN7 a partir de su par (desplazamiento, caracteres) en la posición dada.
+        static string Ucs2(byte[] d, int posicion)
         {
-            int desplazamiento = BitConverter.ToUInt16(d, inicio + offset);
-            int cuantos = BitConverter.ToUInt16(d, inicio + offset + 2);
+            int desplazamiento = BitConverter.ToUInt16(d, posicion);
+            int cuantos = BitConverter.ToUInt16(d, posicion + 2);
             return Encoding.Unicode.GetString(d, desplazamiento, cuantos * 2);
         }
 
@@ -155,7 +156,7 @@ namespace SustitutoSqlServer
             uint version = BitConverter.ToUInt32(d, 4);
             int pedido = BitConverter.ToInt32(d, 8);
             if (pedido >= 512 && pedido <= 32767) tamanoPaquete = pedido;
-            string bd = Ucs2(d, 0, 68, 0);
+            string bd = Ucs2(d, 68);
             MemoryStream m = new MemoryStream();
             BinaryWriter w = new BinaryWriter(m);
             try
