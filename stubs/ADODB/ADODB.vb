@@ -81,10 +81,9 @@ Namespace ADODB
             End Get
         End Property
 
-        Default Public ReadOnly Property Item(ByVal indice As Object) As Field
+        Default Public ReadOnly Property Item(ByVal indice As Integer) As Field
             Get
-                If TypeOf indice Is String Then Return _campos.Find(Function(c) String.Equals(c.Name, CStr(indice), StringComparison.OrdinalIgnoreCase))
-                Return _campos(CInt(indice))
+                Return _campos(indice)
             End Get
         End Property
     End Class

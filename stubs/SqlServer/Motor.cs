@@ -48,7 +48,6 @@ namespace SustitutoSqlServer
         public char Tipo;   // w palabra, s texto, n número, p puntuación, b [nombre], q "nombre"
         public Token(string texto, char tipo) { Texto = texto; Tipo = tipo; }
         public bool Es(string palabra) { return Tipo == 'w' && string.Equals(Texto, palabra, StringComparison.OrdinalIgnoreCase); }
-        public override string ToString() { return Texto; }
     }
 
     [SqliteFunction(Name = "isnumeric", Arguments = 1, FuncType = FunctionType.Scalar)]
