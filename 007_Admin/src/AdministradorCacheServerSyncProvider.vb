@@ -8,23 +8,9 @@ Imports System.Data.SqlClient
 Public Class AdministradorCacheServerSyncProvider
     Inherits Microsoft.Synchronization.Data.Server.DbServerSyncProvider
 
-    Private _usuarioSyncAdapter As UsuarioSyncAdapter
-
     Public Sub New()
         MyBase.New()
         Me.Connection = New SqlConnection(My.MySettings.Default.AdministradorConnectionString)
-        _usuarioSyncAdapter = New UsuarioSyncAdapter
-        Me.SyncAdapters.Add(_usuarioSyncAdapter)
+        Me.SyncAdapters.Add(New UsuarioSyncAdapter)
     End Sub
-
-    Public Property UsuarioSyncAdapter() As UsuarioSyncAdapter
-        Get
-            Return _usuarioSyncAdapter
-        End Get
-        Set(ByVal value As UsuarioSyncAdapter)
-            Me.SyncAdapters.Remove(_usuarioSyncAdapter)
-            _usuarioSyncAdapter = value
-            Me.SyncAdapters.Add(_usuarioSyncAdapter)
-        End Set
-    End Property
 End Class

@@ -67,10 +67,13 @@ Public Class Sas
         End Using
     End Sub
 
-    Public Function Valor(ByVal sql As String) As Object
+    Public Function Valor(ByVal sql As String, ByVal ParamArray parametros() As Object) As Object
         Using cn As New SqlConnection(Conexion)
             cn.Open()
             Using cmd As New SqlCommand(sql, cn)
+                For i As Integer = 0 To parametros.Length - 1 Step 2
+                    cmd.Parameters.AddWithValue(CStr(parametros(i)), parametros(i + 1))
+                Next
                 Return cmd.ExecuteScalar()
             End Using
         End Using

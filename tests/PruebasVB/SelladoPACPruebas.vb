@@ -38,7 +38,7 @@ Public Class SelladoPACPruebas
         Dim uuid As String = CStr(sas.Valor("SELECT UUID FROM ORDEN_TRABAJO_FACTURACION_DETALLES WHERE ID = 1314"))
         Assert.Contains("UUID=""" & uuid & """", timbrado)
         Assert.StartsWith("http://127.0.0.1", CStr(sas.Valor("SELECT URL FROM ORDEN_TRABAJO_FACTURACION_DETALLES WHERE ID = 1314")))
-        Assert.Equal(1, CInt(sas.Valor("SELECT COUNT(*) FROM FACTURAS_CFDI WHERE UUID = '" & uuid & "'")))
+        Assert.Equal(1, CInt(sas.Valor("SELECT COUNT(*) FROM FACTURAS_CFDI WHERE UUID = @uuid", "@uuid", uuid)))
         Assert.Contains(uuid, File.ReadAllText(Path.Combine(sas.Carpeta, "factura.xml")))
     End Sub
 
@@ -85,7 +85,7 @@ Public Class SelladoPACPruebas
         Assert.Equal(timbrado, recuperado)
         Dim uuid As String = CStr(sas.Valor("SELECT UUID FROM ORDEN_TRABAJO_FACTURACION_DETALLES WHERE ID = 1314"))
         Assert.Contains(uuid, recuperado)
-        Assert.Equal(1, CInt(sas.Valor("SELECT COUNT(*) FROM FACTURAS_CFDI WHERE UUID = '" & uuid & "'")))
+        Assert.Equal(1, CInt(sas.Valor("SELECT COUNT(*) FROM FACTURAS_CFDI WHERE UUID = @uuid", "@uuid", uuid)))
         Assert.True(File.Exists(ruta))
     End Sub
 
