@@ -17,8 +17,8 @@ Public Class clsGenerar
     Private IvaRegistrado As Boolean
     Private BlnFacturaDirecta As Boolean
     ''' <summary>
-    ''' One DataSet for all queries. Each loader fills and reads its own named table, and only
-    ''' Rows(0) is ever read.
+    ''' One DataSet for the queries of a GeneraXML call, which starts it empty. Each loader fills
+    ''' and reads its own named table, and only Rows(0) is ever read.
     ''' </summary>
     Private ds As New DataSet
     Private da As SqlDataAdapter
@@ -39,6 +39,7 @@ Public Class clsGenerar
         txtIdCliente = id_Cliente
         RutaBDD = conexion
         RutaXSLT = pathXSLT
+        ds = New DataSet
 
         ' The order matters. ImpuestosNormal must run before the IvaRegistrado check below. Each
         ' loader only shows a message when its row is missing, so generation continues with

@@ -10,6 +10,10 @@ Module Programa
         Dim cfdi As New FacturacionCFDI.clsGenerar()
         Console.WriteLine("Folios antes: " & cfdi.ObtenerFoliosRestantes(args(2), args(5)))
         Dim xml As String = cfdi.GeneraXML(CShort(args(1)), args(0), args(6), args(2), args(3), args(4), False, args(5))
+        If String.IsNullOrEmpty(xml) Then
+            Console.WriteLine("No se recibió ningún CFDI de la factura " & args(2) & "-" & args(1))
+            Return 1
+        End If
         Console.WriteLine(xml)
         Console.WriteLine("Cadena original: " & cfdi.GetCadenaOriginal(xml, args(6)))
         Console.WriteLine("Folios después: " & cfdi.ObtenerFoliosRestantes(args(2), args(5)))

@@ -50,4 +50,22 @@ Public Class FacturacionCFDIPruebas
         Assert.Equal(2, cfdi.CancelarFactura(serie, "12", "CLIENTE1"))
         Assert.Equal(0, cfdi.VerificaCFDI(Guid.NewGuid().ToString(), "CLIENTE1"))
     End Sub
+
+    <Fact>
+    Public Sub DosFacturasConLaMismaInstanciaDanDosCFDI()
+        Dim otra As String = "T" & serie.Substring(1)
+        sas.Ejecutar("INSERT INTO ORDENTRABAJO VALUES (501, '30', '1'); INSERT INTO ORDEN_TRABAJO_FACTURACION VALUES (501, @s, 1); INSERT INTO CFDI VALUES (@s, '30001000000200001424');" &
+                     "INSERT INTO ORDEN_TRABAJO_FACTURACION_DETALLES (ID, ORDEN, NO_FACTURA, FECHA_IMPRESION, IMPORTE, IVA) VALUES (1316, 501, 77, '2024-03-07 09:00:00', 2000, 320)", "@s", otra)
+        Dim cfdi As New clsGenerar()
+
+        Dim primero As String = cfdi.GeneraXML(77, sas.Conexion, xslt, otra, "1", "30", False, "CLIENTE1")
+        Dim segundo As String = cfdi.GeneraXML(12, sas.Conexion, xslt, serie, "1", "30", False, "CLIENTE1")
+
+        Assert.Contains("serie=""" & otra & """ folio=""77""", primero)
+        Assert.Contains("subTotal=""2000""", primero)
+        Assert.Contains("importe=""320""", primero)
+        Assert.Contains("serie=""" & serie & """ folio=""12""", segundo)
+        Assert.Contains("subTotal=""1000""", segundo)
+        Assert.Contains("importe=""160""", segundo)
+    End Sub
 End Class
