@@ -2,7 +2,8 @@
 // sobre un archivo SQLite por base de datos (Mono.Data.Sqlite). Solo traduce lo que el proyecto usa:
 // nombres entre [corchetes] y con dbo., literales N'…', ISNULL, CONVERT(decimal|float|int|varchar, x[, 126]),
 // isnumeric, RTRIM, identity(1,1), TEXT, EXCEPT, '+' entre textos, varias sentencias en un lote,
-// DECLARE/SET de variables, @@rowcount, CREATE DATABASE, USE y procedimientos almacenados con RETURN.
+// DECLARE/SET de variables, @@rowcount, CREATE DATABASE, USE y procedimientos almacenados con RETURN; las
+// columnas DATETIME guardan una sola forma de la fecha y SUM, MIN y MAX conservan la escala decimal.
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -249,6 +250,7 @@ namespace SustitutoSqlServer
             List<int> escalas;
             string sql = Traducir(s, vars, out escalas);
             Resultado r = Consulta(sql, vars, escalas);
+            if (uno == "CREATE" && dos == "TABLE") Fechas(Nombre(s[s.FindIndex(x => x.Texto == "(") - 1]));
             if (r.Columnas != null && FmtOnly) r.Filas.Clear();
             cuentaFilas = r.Cuenta < 0 ? 0 : r.Cuenta;
             res.Add(r);
@@ -450,6 +452,21 @@ namespace SustitutoSqlServer
             return r;
         }
 
+        // Una columna DATETIME guarda su texto en la forma en que llegan los parámetros de fecha (yyyy-MM-dd HH:mm:ss[.fff]):
+        // como en SQL Server, el literal '2025-01-31' y un parámetro con la misma fecha son iguales.
+        void Fechas(string tabla)
+        {
+            foreach (object[] c in Consulta("PRAGMA table_info([" + tabla + "])", new Dictionary<string, object>(), null).Filas)
+            {
+                string tipo = Convert.ToString(c[2]).ToUpperInvariant(), v = "NEW.[" + c[1] + "]";
+                if (!tipo.Contains("DATE") && !tipo.Contains("TIME")) continue;
+                string fecha = "CASE WHEN strftime('%f', " + v + ") LIKE '%.000' THEN datetime(" + v + ") ELSE strftime('%Y-%m-%d %H:%M:%f', " + v + ") END";
+                foreach (string evento in new[] { "INSERT", "UPDATE OF [" + c[1] + "]" })
+                    NoConsulta("CREATE TRIGGER [__fecha " + tabla + " " + c[1] + " " + evento[0] + "] AFTER " + evento + " ON [" + tabla + "] WHEN typeof(" + v + ") = 'text' AND " +
+                        v + " <> " + fecha + " BEGIN UPDATE [" + tabla + "] SET [" + c[1] + "] = " + fecha + " WHERE rowid = NEW.rowid; END");
+            }
+        }
+
         // La lista de SELECT: 'alias' = expr pasa a expr AS 'alias'; anota la escala de las columnas decimales.
         static List<Token> Seleccion(List<Token> t, out List<int> escalas)
         {
@@ -475,9 +492,7 @@ namespace SustitutoSqlServer
                 List<Token> x = item;
                 if (x.Count > 2 && x[0].Tipo == 's' && x[1].Texto == "=")
                     x = x.Skip(2).Concat(new[] { new Token("AS", 'w'), x[0] }).ToList();
-                int escala = -1;
-                if (x[0].Tipo == 'd') escala = int.Parse(x[0].Texto.Substring(x[0].Texto.LastIndexOf(',') + 1).TrimEnd(')', ' '));
-                else if (x[0].Tipo == 'n' && x[0].Texto.Contains(".")) escala = x[0].Texto.Length - x[0].Texto.IndexOf('.') - 1;
+                int escala = Escala(x, t);
                 if (x[x.Count - 1].Texto == "*") escalas = null;
                 if (escalas != null) escalas.Add(escala);
                 r.AddRange(x);
@@ -485,6 +500,23 @@ namespace SustitutoSqlServer
             r.AddRange(t.Skip(hasta));
             if (limite != null) { r.Add(new Token("LIMIT", 'w')); r.Add(new Token(limite, 'n')); }
             return r;
+        }
+
+        // La escala de un elemento de la lista: CONVERT(decimal(p,s), …), un número con punto, o SUM, MIN o MAX de
+        // uno de ellos o de la columna que lo lleva como alias en una tabla derivada (como en SQL Server).
+        static int Escala(List<Token> x, List<Token> t)
+        {
+            if (x[0].Tipo == 'n' && x[0].Texto.Contains(".")) return x[0].Texto.Length - x[0].Texto.IndexOf('.') - 1;
+            Token k = x[0];
+            if (x.Count > 3 && (k.Es("SUM") || k.Es("MIN") || k.Es("MAX")) && x[1].Texto == "(")
+            {
+                int cierre = Cierre(x, 1);
+                if (cierre != 3 && !(cierre == 5 && x[3].Texto == ".")) return -1;
+                k = x[cierre - 1];
+                for (int j = 0; k.Tipo != 'd' && j + 2 < t.Count; j++)
+                    if (t[j].Tipo == 'd' && string.Equals(Nombre(t[t[j + 1].Es("AS") ? j + 2 : j + 1]), Nombre(k), StringComparison.OrdinalIgnoreCase)) k = t[j];
+            }
+            return k.Tipo == 'd' ? int.Parse(k.Texto.Substring(k.Texto.LastIndexOf(',') + 1).TrimEnd(')', ' ')) : -1;
         }
 
         // '+' entre textos es concatenación en T-SQL.

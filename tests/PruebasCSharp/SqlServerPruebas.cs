@@ -50,6 +50,23 @@ namespace PruebasCSharp
         }
 
         [Fact]
+        public void FechaDeUnLiteralSeGuardaDesdeElDataSet()
+        {
+            sql.ExecuteQuerySet("CREATE TABLE Cliente (clave INT NOT NULL PRIMARY KEY, saldo DECIMAL(12,2), alta DATETIME); INSERT INTO Cliente VALUES (10, 1234.56, '2025-01-31'); INSERT INTO Cliente VALUES (20, 0.10, GETDATE())", cn);
+            DataSet ds = sql.ExecuteQueryGet("SELECT * FROM Cliente", cn, "Cliente");
+            foreach (DataRow fila in ds.Tables["Cliente"].Rows) fila["saldo"] = (decimal)fila["saldo"] * 2;
+
+            Assert.True(sql.ExecuteQueryUpdate("SELECT * FROM Cliente", cn, "Cliente", ds));
+            Assert.Equal("2469.12", sql.ExecuteQueryGetString("SELECT saldo FROM Cliente WHERE clave = 10", cn));
+        }
+
+        [Fact]
+        public void SumaDecimalConservaLaEscala()
+        {
+            Assert.Equal("150.00", sql.ExecuteQueryGetString("SELECT SUM(x) FROM (SELECT CONVERT(decimal(12,2),150) AS x) t", cn));
+        }
+
+        [Fact]
         public void ProcedimientoDevuelveUno()
         {
             sql.ExecuteQuerySet("CREATE PROCEDURE dbo.Uno @valor int AS RETURN @valor", cn);

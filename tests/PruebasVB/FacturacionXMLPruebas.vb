@@ -50,8 +50,8 @@ Public Class FacturacionXMLPruebas
         Dim xml As String = New clsReciboElectronico().GeneraXML(900, sas.ConexionADO, xslt, Path.Combine(sas.Carpeta, "recibo.xml"))
 
         Assert.Empty(avisos.Mensajes)
-        Assert.Contains("<cfdi:Retencion impuesto=""ISR"" importe=""100""", xml)
-        Assert.Contains("<cfdi:Traslado impuesto=""IVA"" tasa=""16"" importe=""160""", xml)
+        Assert.Contains("<cfdi:Retencion impuesto=""ISR"" importe=""100.00""", xml)
+        Assert.Contains("<cfdi:Traslado impuesto=""IVA"" tasa=""16"" importe=""160.00""", xml)
         Assert.True(SelladoPACPruebas.SelloVerifica(xml, xslt))
     End Sub
 End Class

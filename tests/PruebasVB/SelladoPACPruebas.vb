@@ -109,9 +109,9 @@ Public Class SelladoPACPruebas
 
         Assert.Empty(avisos.Mensajes)
         Assert.Contains("totalImpuestosRetenidos=""206.67""", xml)
-        Assert.Contains("<cfdi:Retencion impuesto=""ISR"" importe=""100""", xml)
+        Assert.Contains("<cfdi:Retencion impuesto=""ISR"" importe=""100.00""", xml)
         Assert.Contains("<cfdi:Retencion impuesto=""IVA"" importe=""106.67""", xml)
-        Assert.Contains("<cfdi:Traslado impuesto=""IVA"" tasa=""16"" importe=""160""", xml)
+        Assert.Contains("<cfdi:Traslado impuesto=""IVA"" tasa=""16"" importe=""160.00""", xml)
         Assert.True(SelloVerifica(xml, xslt))
     End Sub
 
