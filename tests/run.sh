@@ -19,8 +19,11 @@ pids+=($!)
 # Sustituto del PAC (timbrado y caché) en 127.0.0.1:8096.
 mono stubs/PAC/bin/Debug/net48/PAC.exe 8096 "$TMP/pac" > "$TMP/pac.log" 2>&1 &
 pids+=($!)
-# Sustituto del servicio SelloDigitalCFDI en 127.0.0.1:8097.
-mono stubs/SelloDigitalCFDI/bin/Debug/net48/SelloDigitalCFDI.exe 8097 "$TMP/cfdi" > "$TMP/cfdi.log" 2>&1 &
+# Sustituto del servicio SelloDigitalCFDI en 127.0.0.1:8097, que sella con un certificado y llave de prueba.
+openssl req -x509 -newkey rsa:2048 -nodes -keyout "$TMP/sello.pem" -out "$TMP/sello.crt" -days 30 -subj /CN=SELLO/ -set_serial 0x3330303031303030303030323030303031343234 2> /dev/null
+openssl x509 -in "$TMP/sello.crt" -outform DER -out "$TMP/sello.cer"
+openssl pkcs8 -topk8 -in "$TMP/sello.pem" -outform DER -out "$TMP/sello.key" -passout pass:12345678a
+mono stubs/SelloDigitalCFDI/bin/Debug/net48/SelloDigitalCFDI.exe 8097 "$TMP/cfdi" "$TMP/sello.cer" "$TMP/sello.key" 12345678a > "$TMP/cfdi.log" 2>&1 &
 pids+=($!)
 # Espera a que los cuatro sustitutos escuchen.
 for puerto in 1433 8095 8096 8097; do

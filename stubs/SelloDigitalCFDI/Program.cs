@@ -1,21 +1,31 @@
 // Sustituto del servicio SelloDigitalCFDI que llama 009 (SOAP document/literal, espacio de nombres
 // http://ws.cfdi.telvonia.com), en http://127.0.0.1:<puerto>/CFDI_SELLO32/services/SelloDigitalCFDI.
-// - generarCFDI(cws, codigo): arma un CFDI 3.2 con los datos del ComprobanteWSCFDI recibido, lo timbra (UUID y
-//   FechaTimbrado en tfd:TimbreFiscalDigital), lo guarda por serie y folio y devuelve el XML.
+// - generarCFDI(cws, codigo): arma un CFDI 3.2 con los datos del ComprobanteWSCFDI recibido y lo sella con el
+//   certificado y la llave de prueba que recibe al arrancar (hechos con openssl: .cer DER y .key PKCS#8 cifrado
+//   con contraseña): sello es la firma SHA-1/RSA de su cadena original (la hoja XSLT de 006,
+//   cadenaoriginal_3_2.xslt), certificado el certificado en Base64 y noCertificado su número (la serie leída como
+//   texto). Lo timbra (tfd:TimbreFiscalDigital con UUID, FechaTimbrado, selloCFD, noCertificadoSAT y selloSAT, firma
+//   SHA-1/RSA del sustituto sobre la cadena del timbre, como el sustituto del PAC), lo guarda por serie y folio y
+//   devuelve el XML.
 // - getXMLCFDI, getXMLFileCFDI, getXmlPool(serie, folio, codigo): el XML guardado, o "" si no hay.
 // - cancelarFacturaCFDI(serie, folio, codigo): 1 cancelado ahora, 2 ya estaba cancelado, 0 no existe.
 // - verificaCFDI(uuid, codigo): 1 vigente, 2 cancelado, 0 no existe.
-// - getFoliosRestantesCFDI(serie, codigo): los folios de la serie (los del tercer argumento, 100 si no se da)
+// - getFoliosRestantesCFDI(serie, codigo): los folios de la serie (los del último argumento, 100 si no se da)
 //   menos los CFDI generados en ella.
 // Un código de cliente vacío se rechaza: SOAP Fault en generarCFDI, "" en las consultas y -1 en los códigos.
-// Uso: mono SelloDigitalCFDI.exe [puerto=8097] [carpeta=./cfdi] [folios por serie=100]
+// Uso: mono SelloDigitalCFDI.exe <puerto> <carpeta> <certificado.cer> <llave.key> <contraseña> [folios por serie=100]
 using System;
 using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Net;
+using System.Security.Cryptography;
+using System.Security.Cryptography.X509Certificates;
 using System.Text;
 using System.Xml;
+using System.Xml.Xsl;
+using Org.BouncyCastle.Crypto;
+using Org.BouncyCastle.Security;
 
 namespace SustitutoSelloDigitalCFDI
 {
@@ -24,14 +34,29 @@ namespace SustitutoSelloDigitalCFDI
         const string Ws = "http://ws.cfdi.telvonia.com";
         const string Cfdi = "http://www.sat.gob.mx/cfd/3";
         const string Tfd = "http://www.sat.gob.mx/TimbreFiscalDigital";
-        static string carpeta;
+        static string carpeta, certificado, noCertificado, noCertificadoSAT;
         static int folios;
+        static AsymmetricKeyParameter llave;
+        static readonly RSACryptoServiceProvider llaveSAT = new RSACryptoServiceProvider(2048);
+        static readonly XslCompiledTransform cadenaOriginal = new XslCompiledTransform();
 
-        static void Main(string[] args)
+        static int Main(string[] args)
         {
-            string puerto = args.Length > 0 ? args[0] : "8097";
-            carpeta = Path.GetFullPath(args.Length > 1 ? args[1] : "cfdi");
-            folios = args.Length > 2 ? int.Parse(args[2]) : 100;
+            if (args.Length < 5)
+            {
+                Console.Error.WriteLine("Uso: mono SelloDigitalCFDI.exe <puerto> <carpeta> <certificado.cer> <llave.key> <contraseña> [folios por serie=100]");
+                return 1;
+            }
+            string puerto = args[0];
+            carpeta = Path.GetFullPath(args[1]);
+            X509Certificate2 cer = new X509Certificate2(args[2]);
+            certificado = Convert.ToBase64String(cer.RawData);
+            noCertificado = Encoding.ASCII.GetString(cer.GetSerialNumber().Reverse().ToArray());
+            llave = PrivateKeyFactory.DecryptKey(args[4].ToCharArray(), File.ReadAllBytes(args[3]));
+            folios = args.Length > 5 ? int.Parse(args[5]) : 100;
+            cadenaOriginal.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "cadenaoriginal_3_2.xslt"));
+            using (SHA1 sha = SHA1.Create())
+                noCertificadoSAT = string.Concat(sha.ComputeHash(llaveSAT.ExportCspBlob(false)).Take(10).Select(b => (b % 100).ToString("00")));
             Directory.CreateDirectory(carpeta);
             HttpListener escucha = new HttpListener();
             escucha.Prefixes.Add("http://127.0.0.1:" + puerto + "/");
@@ -155,10 +180,25 @@ namespace SustitutoSelloDigitalCFDI
                 XmlElement t = Nodo(im, "Traslados");
                 foreach (XmlElement tr in traslados.ChildNodes.OfType<XmlElement>()) Atributos(Nodo(t, "Traslado"), tr, "impuesto", "tasa", "importe");
             }
+            c.SetAttribute("noCertificado", noCertificado);
+            c.SetAttribute("certificado", certificado);
+            StringWriter cadena = new StringWriter();
+            cadenaOriginal.Transform(d, null, cadena);
+            ISigner firma = SignerUtilities.GetSigner("SHA1withRSA");
+            firma.Init(true, llave);
+            byte[] datos = Encoding.UTF8.GetBytes(cadena.ToString());
+            firma.BlockUpdate(datos, 0, datos.Length);
+            string sello = Convert.ToBase64String(firma.GenerateSignature());
+            c.SetAttribute("sello", sello);
+
+            string uuid = Guid.NewGuid().ToString().ToUpperInvariant(), fecha = DateTime.Now.ToString("yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture);
             XmlElement timbre = (XmlElement)Nodo(c, "Complemento").AppendChild(d.CreateElement("tfd", "TimbreFiscalDigital", Tfd));
             timbre.SetAttribute("version", "1.0");
-            timbre.SetAttribute("UUID", Guid.NewGuid().ToString().ToUpperInvariant());
-            timbre.SetAttribute("FechaTimbrado", DateTime.Now.ToString("yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture));
+            timbre.SetAttribute("UUID", uuid);
+            timbre.SetAttribute("FechaTimbrado", fecha);
+            timbre.SetAttribute("selloCFD", sello);
+            timbre.SetAttribute("noCertificadoSAT", noCertificadoSAT);
+            timbre.SetAttribute("selloSAT", Convert.ToBase64String(llaveSAT.SignData(Encoding.UTF8.GetBytes("||1.0|" + uuid + "|" + fecha + "|" + sello + "|" + noCertificadoSAT + "||"), "SHA1")));
             using (StringWriter sw = new StringWriter())
             {
                 d.Save(sw);

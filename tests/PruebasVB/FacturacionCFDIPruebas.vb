@@ -31,6 +31,7 @@ Public Class FacturacionCFDIPruebas
         Assert.Contains("descripcion=""PUBLICACION DE EDICTO"" valorUnitario=""1000"" importe=""1000""", xml)
         Assert.Contains("<cfdi:Traslado impuesto=""IVA"" tasa=""16"" importe=""160"" />", xml)
         Assert.Contains("tfd:TimbreFiscalDigital", xml)
+        Assert.True(SelladoPACPruebas.SelloVerifica(xml, xslt))
         Assert.Equal(antes - 1, cfdi.ObtenerFoliosRestantes(serie, "CLIENTE1"))
         Assert.Equal(xml, cfdi.GetXML(serie, "12", "CLIENTE1"))
         Assert.StartsWith("||3.2|", cfdi.GetCadenaOriginal(xml, xslt))
