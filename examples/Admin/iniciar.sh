@@ -10,5 +10,6 @@ export MONO_IOMAP=all
 mono stubs/SqlServer/bin/Debug/net48/SqlServer.exe 1433 "$D" > "$D/sqlserver.log" 2>&1 &
 SQL=$!
 trap 'kill $SQL' EXIT
-sleep 1
+# Espera a que el sustituto escuche.
+for _ in $(seq 1 100); do (echo > /dev/tcp/127.0.0.1/1433) 2>/dev/null && break; sleep 0.2; done
 mono 007_Admin/src/bin/Debug/net48/Admin.exe

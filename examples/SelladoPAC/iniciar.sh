@@ -13,7 +13,10 @@ SQL=$!
 mono stubs/PAC/bin/Debug/net48/PAC.exe 8096 "$D/pac" > "$D/pac.log" 2>&1 &
 PAC=$!
 trap 'kill $SQL $PAC' EXIT
-sleep 1
+# Espera a que los sustitutos escuchen.
+for puerto in 1433 8096; do
+  for _ in $(seq 1 100); do (echo > /dev/tcp/127.0.0.1/$puerto) 2>/dev/null && break; sleep 0.2; done
+done
 
 # Certificado y llave del emisor (de prueba, hechos aquí)
 openssl req -x509 -newkey rsa:2048 -nodes -keyout "$D/llave.pem" -out "$D/cert.pem" -days 365 -subj /CN=EMISOR/ -set_serial 0x3330303031303030303030323030303031343234 2> /dev/null
