@@ -29,11 +29,13 @@ pids+=($!)
 for puerto in 1433 8095 8096 8097; do
   for _ in $(seq 1 100); do (echo > /dev/tcp/127.0.0.1/$puerto) 2>/dev/null && break; sleep 0.2; done
 done
-passed=0; failed=0; rc=0
+passed=0; failed=0; rc=0; pantalla=90
 for dll in tests/*/bin/Debug/net48/Pruebas*.dll; do
   name=$(basename "$dll" .dll)
   [ "$(basename "$(dirname "$(dirname "$(dirname "$(dirname "$dll")")")")")" = "$name" ] || continue
-  xvfb-run -a mono "$RUNNER" "$dll" -parallel none > "$TMP/$name.log" 2>&1 || rc=1
+  # Cada proyecto busca pantalla desde otro número: el Xvfb del anterior puede seguir cerrándose.
+  pantalla=$((pantalla + 10))
+  xvfb-run -a -n $pantalla mono "$RUNNER" "$dll" -parallel none > "$TMP/$name.log" 2>&1 || rc=1
   cat "$TMP/$name.log"
   line=$(grep -E "^ +$name +Total:" "$TMP/$name.log" | tail -1)
   if [ -z "$line" ]; then rc=1; failed=$((failed + 1)); continue; fi

@@ -11,7 +11,7 @@ Public Class Avisos
 
     Public ReadOnly Mensajes As New List(Of String)
     Private ReadOnly _hilo As Thread
-    Private _activo As Boolean = True
+    Private ReadOnly _fin As New ManualResetEvent(False)
 
     Public Sub New()
         _hilo = New Thread(AddressOf Vigilar)
@@ -20,8 +20,7 @@ Public Class Avisos
     End Sub
 
     Private Sub Vigilar()
-        While _activo
-            Thread.Sleep(100)
+        While Not _fin.WaitOne(100)
             Dim formas As Form()
             Try
                 formas = Application.OpenForms.Cast(Of Form)().ToArray()
@@ -42,7 +41,9 @@ Public Class Avisos
         End While
     End Sub
 
+    ''' <summary>Termina la vigilancia antes de volver, para que no cierre los cuadros de la prueba siguiente.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        _activo = False
+        _fin.Set()
+        _hilo.Join()
     End Sub
 End Class
