@@ -1,6 +1,7 @@
 using System;
 using System.Data.SqlClient;
 using System.Data;
+using System.Text.RegularExpressions;
 
 namespace BasedeDatos
 {
@@ -32,7 +33,7 @@ namespace BasedeDatos
             }
             finally
             {
-                conn.Close();
+                if (conn != null) conn.Close();
             }
         }
 
@@ -44,12 +45,14 @@ namespace BasedeDatos
                 conn = new SqlConnection(strConnexion);
                 conn.Open();
                 command = new SqlCommand(query, conn);
-                resultReader = command.ExecuteReader();
+                // Al cerrar el lector se cierra también su conexión
+                resultReader = command.ExecuteReader(CommandBehavior.CloseConnection);
                 return resultReader;
             }
             catch
             {
-                return resultReader;
+                if (conn != null) conn.Close();
+                return resultReader = null;
             }
             finally
             {
@@ -69,11 +72,11 @@ namespace BasedeDatos
             }
             catch
             {
-                return resultString;
+                return resultString = null;
             }
             finally
             {
-                conn.Close();
+                if (conn != null) conn.Close();
             }
         }
 
@@ -96,7 +99,7 @@ namespace BasedeDatos
             }
             finally
             {
-                conn.Close();
+                if (conn != null) conn.Close();
             }
 
         }
@@ -119,7 +122,7 @@ namespace BasedeDatos
             }
             finally
             {
-                conn.Close();
+                if (conn != null) conn.Close();
             }
 
         }
@@ -140,7 +143,7 @@ namespace BasedeDatos
             }
             finally
             {
-                conn.Close();
+                if (conn != null) conn.Close();
             }
         }
 
@@ -148,10 +151,24 @@ namespace BasedeDatos
         {
             try
             {
-                String query = "DECLARE @return_value int EXEC @return_value=dbo." + nombreProcedimiento + " " + Parametros + " SELECT 'Return Value' = @return_value";
+                // Parametros ("@nombre = valor, ..." o solo los valores): cada valor va como parámetro de la consulta
+                command = new SqlCommand();
+                String argumentos = "";
+                int leidos = 0;
+                foreach (Match m in Regex.Matches(Parametros, @"\G\s*(?:(@\w+)\s*=\s*)?(?:N?'((?:[^']|'')*)'|([^,']*?))\s*(?:,|$)"))
+                {
+                    if (m.Length == 0) continue;
+                    leidos += m.Length;
+                    String valor = m.Groups[2].Success ? m.Groups[2].Value.Replace("''", "'") : m.Groups[3].Value;
+                    argumentos += (argumentos == "" ? "" : ", ") + (m.Groups[1].Success ? m.Groups[1].Value + " = " : "") + "@p" + command.Parameters.Count;
+                    command.Parameters.AddWithValue("@p" + command.Parameters.Count, m.Groups[2].Success || !valor.Equals("NULL", StringComparison.OrdinalIgnoreCase) ? (object)valor : DBNull.Value);
+                }
+                if (leidos != Parametros.Length) return false;
+                String query = "DECLARE @return_value int EXEC @return_value=dbo.[" + nombreProcedimiento.Replace("]", "]]") + "] " + argumentos + " SELECT 'Return Value' = @return_value";
                 conn = new SqlConnection(strConnexion);
                 conn.Open();
-                command = new SqlCommand(query, conn);
+                command.CommandText = query;
+                command.Connection = conn;
                 if (1 == Convert.ToInt32(command.ExecuteScalar())) return true;
                 return false;
             }
@@ -161,7 +178,7 @@ namespace BasedeDatos
             }
             finally
             {
-                conn.Close();
+                if (conn != null) conn.Close();
             }
         }
     }

@@ -25,10 +25,12 @@ namespace BRARAVAN.AdministracionInterface
 
                 sSQL = "select * from Usuario,Usuario_tiene_Componente where  " +
                 "Usuario_idUsuario=idUsuario and Usuario_idUsuario='" + Escapar(Usuario) +"' and Pasword='"+Escapar(Password)+"' and Componente_Sistema_idSistema='"+Escapar(Sistema)+"'" ;
-                drResultado = objSqlserver.ExecuteQueryGetReader(sSQL, conexion);
-                while (drResultado.Read())
+                using (drResultado = objSqlserver.ExecuteQueryGetReader(sSQL, conexion))
                 {
-                    return true;
+                    while (drResultado.Read())
+                    {
+                        return true;
+                    }
                 }
                 return false;
             }
@@ -50,11 +52,13 @@ namespace BRARAVAN.AdministracionInterface
                 sSQL = "Select Estado_idEstado from Componente, Usuario_tiene_Componente where NombreComponente=Componente_NombreComponente " +
                 "and NombreComponente='" + Escapar(nombreObjeto) + "' and Sistema_idSistema='"+Escapar(nombreSistema)+"' and Usuario_idusuario='" + Escapar(Usuario) + "'";
                 atributo = "";
-                drResultado = objSqlserver.ExecuteQueryGetReader(sSQL,conexion);
-                while (drResultado.Read())
+                using (drResultado = objSqlserver.ExecuteQueryGetReader(sSQL,conexion))
                 {
+                    while (drResultado.Read())
+                    {
 
-                    atributo = drResultado.GetValue(0).ToString();
+                        atributo = drResultado.GetValue(0).ToString();
+                    }
                 }
                 return int.Parse(atributo);
             }

@@ -22,12 +22,14 @@ namespace BRARAVAN.AdministracionInterface
                 SqlDataReader drResultado;
 
                 sSQL = "Select Estado_idEstado,Componente_NombreComponente from Usuario_tiene_Componente where Componente_Sistema_idSistema='" + Permisos.Escapar(nombreSistema) + "' and Usuario_idusuario='" + Permisos.Escapar(Usuario) + "'";
-                drResultado = objSqlserver.ExecuteQueryGetReader(sSQL, conexion);
-                while (drResultado.Read())
+                using (drResultado = objSqlserver.ExecuteQueryGetReader(sSQL, conexion))
                 {
+                    while (drResultado.Read())
+                    {
 
-                    ListPermisos.Add(objPermisos.getPermisos(Usuario, drResultado.GetValue(1).ToString(), nombreSistema, conexion));
-                    ListObjetos.Add(drResultado.GetValue(1).ToString());
+                        ListPermisos.Add(objPermisos.getPermisos(Usuario, drResultado.GetValue(1).ToString(), nombreSistema, conexion));
+                        ListObjetos.Add(drResultado.GetValue(1).ToString());
+                    }
                 }
             }
             catch

@@ -36,6 +36,20 @@ namespace PruebasCSharp
         }
 
         [Fact]
+        public void ConsultasRepetidasDevuelvenSusConexiones()
+        {
+            string dos = cn + ";Max Pool Size=2;Connect Timeout=3";
+            for (int i = 0; i < 3; i++)
+            {
+                Assert.True(new Permisos().acceso("ana", "secreto", "Facturas", dos));
+                Assert.Equal(21, new Permisos().getPermisos("ana", "btnGuardar", "Facturas", dos));
+                PermisosT t = new PermisosT();
+                t.getPermisos("ana", "Facturas", dos);
+                Assert.True(t.Agregar("btnGuardar"));
+            }
+        }
+
+        [Fact]
         public void PermisosTCargaCadaObjeto()
         {
             PermisosT t = new PermisosT();

@@ -28,11 +28,23 @@ namespace PruebasCSharp
         [Fact]
         public void ErroresDevuelvenElValorDeFalla()
         {
+            Assert.Equal("1", sql.ExecuteQueryGetString("SELECT 1", cn));
+            sql.ExecuteQueryGetReader("SELECT 1", cn).Close();
             Assert.False(sql.ExecuteQuerySet("INSERT INTO NoExiste VALUES (1)", cn));
             Assert.Empty(sql.ExecuteQueryGet("SELECT * FROM NoExiste", cn).Tables);
             Assert.Null(sql.ExecuteQueryGetString("SELECT * FROM NoExiste", cn));
             Assert.Null(sql.ExecuteQueryGetReader("SELECT * FROM NoExiste", cn));
             Assert.False(sql.ExecuteStoreProcedure("", "NoExiste", cn));
+        }
+
+        [Fact]
+        public void LectorCerradoDevuelveSuConexion()
+        {
+            string una = cn + ";Max Pool Size=1;Connect Timeout=3";
+            sql.ExecuteQuerySet("CREATE TABLE Cliente (id INT NOT NULL PRIMARY KEY); INSERT INTO Cliente VALUES (1)", una);
+            for (int i = 0; i < 3; i++)
+                using (var rd = sql.ExecuteQueryGetReader("SELECT id FROM Cliente", una))
+                    Assert.True(rd.Read());
         }
 
         [Fact]
@@ -72,6 +84,8 @@ namespace PruebasCSharp
             sql.ExecuteQuerySet("CREATE PROCEDURE dbo.Uno @valor int AS RETURN @valor", cn);
             Assert.True(sql.ExecuteStoreProcedure("@valor = 1", "Uno", cn));
             Assert.False(sql.ExecuteStoreProcedure("0", "Uno", cn));
+            sql.ExecuteQuerySet("CREATE PROCEDURE dbo.[Es Ana] @nombre varchar(20) AS RETURN CASE WHEN @nombre = 'Ana, O''Brien' THEN 1 ELSE 0 END", cn);
+            Assert.True(sql.ExecuteStoreProcedure("@nombre = N'Ana, O''Brien'", "Es Ana", cn));
         }
     }
 }
