@@ -51,9 +51,8 @@ namespace Braravan
 
 			//validar si es una fecha correcta
 			DateTime tempFecha; bool result;
-			// The day is fixed at 01 so that only month and year are checked. The string is parsed
-			// with the current culture, so the day/month order depends on the machine settings.
-			result = DateTime.TryParse("01/" + mesAño.Substring(0, 2) + "/" + mesAño.Substring(2, 4), out tempFecha);
+			// The day is fixed at 01 so that only month and year are checked, always as dd/MM/yyyy.
+			result = DateTime.TryParseExact("01/" + mesAño.Substring(0, 2) + "/" + mesAño.Substring(2, 4), "dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out tempFecha);
 			if(!result)
 				throw new Exception(String.Format("El argumento {0} no es correcto, verifique", mesAño));
 
