@@ -286,7 +286,7 @@ Public Class Administracion
         DTable.Columns.Add("Componente")
         DTable.Columns.Add("Habilitado")
 
-        q = "select idGrupo,idUsuario,idSistema,NombreComponente,NombreEstado from Usuario ,Usuario_tiene_Componente ,Componente, Estado,Grupo,Sistema where Grupo_idGrupo=idGrupo and idUsuario=Usuario_idusuario and idComponente=Componente_idComponente and idEstado=Estado_idEstado and " + Identificador(filtro) + "='" + Texto(usuario) + "'"
+        q = "select idGrupo,idUsuario,idSistema,NombreComponente,NombreEstado from Usuario ,Usuario_tiene_Componente ,Componente, Estado,Grupo,Sistema where Grupo_idGrupo=idGrupo and idUsuario=Usuario_idusuario and NombreComponente=Componente_NombreComponente and Sistema_idSistema=Componente_Sistema_idSistema and idSistema=Sistema_idSistema and idEstado=Estado_idEstado and " + Identificador(filtro) + "='" + Texto(usuario) + "'"
 
         util = objSqlServer.ExecuteQueryGetReader(q, conexion)
 

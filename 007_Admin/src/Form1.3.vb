@@ -310,10 +310,8 @@ Partial Public Class Form1
     End Sub
 
     Private Sub ButtonAceptarActualizarUsuario_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        ' The group value is parsed as an Integer and turned back into text, so it must be
-        ' numeric or Integer.Parse throws FormatException. The round trip also normalises the
-        ' text, so "007" is sent as "7".
-        objAdministracion.ActualizarUsuario(ComboBoxActualizarUsuario.Text, TextBoxActualizarPassword.Text, CStr(Integer.Parse(ComboBoxActualizarGrupo.SelectedValue.ToString)), Conexion)
+        ' The group value is the group name from column 0 of Grupo and is sent as it is.
+        objAdministracion.ActualizarUsuario(ComboBoxActualizarUsuario.Text, TextBoxActualizarPassword.Text, ComboBoxActualizarGrupo.SelectedValue.ToString, Conexion)
     End Sub
 
     Private Sub ComboBoxVistaGrupoUsuario_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)

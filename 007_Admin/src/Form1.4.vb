@@ -562,7 +562,7 @@ Partial Public Class Form1
         chkValue = Not chkValue
 
         For i As Integer = 0 To DataGridView1.RowCount - 1
-            For j As Integer = 1 To DataGridView1.ColumnCount - 2
+            For j As Integer = 2 To DataGridView1.ColumnCount - 2
                 DataGridView1.Rows(i).Cells(j).Value = chkValue
             Next
             DataGridView1.Rows(i).Cells(DataGridView1.ColumnCount - 1).Tag = chkValue

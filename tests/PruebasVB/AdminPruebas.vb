@@ -141,6 +141,7 @@ Public Class AdminPruebas
         forma.DataGridView1.Item("Imprimir", 0).Value = True
         forma.Button17.PerformClick()
         Assert.Equal(20, New BRARAVAN.AdministracionInterface.Permisos().getPermisos("ana", "btnGuardar", "Facturas", conexion))
+        Assert.Equal("Ventas|ana|Facturas|btnGuardar|10100", String.Join("|", admin.GetComponenteEstadoSistema("Grupo_idGrupo", "Ventas", conexion).Tables(0).Rows.Cast(Of DataRow)().Single().ItemArray))
 
         forma.ButtonConfigurarPermisos.PerformClick()
         Assert.Equal(New Object() {True, False, True, False, False}, New String() {"Agregar", "Editar", "Imprimir", "Ejecutar", "Eliminar"}.Select(Function(c) CType(If(forma.DataGridView1.Item(c, 0).Value, False), Object)).ToArray())
