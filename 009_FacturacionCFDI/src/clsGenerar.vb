@@ -40,6 +40,7 @@ Public Class clsGenerar
         RutaBDD = conexion
         RutaXSLT = pathXSLT
         ds = New DataSet
+        IvaRegistrado = False
 
         ' The order matters. ImpuestosNormal must run before the IvaRegistrado check below. Each
         ' loader only shows a message when its row is missing, so generation continues with
@@ -54,9 +55,8 @@ Public Class clsGenerar
             Emisor()
         End If
 
-        ' IvaRegistrado is set only in ImpuestosNormal. On the direct-invoice path it keeps its
-        ' earlier value, which is False on a fresh instance, so that path returns an empty string
-        ' without calling the service.
+        ' IvaRegistrado is set only in ImpuestosNormal. On the direct-invoice path it stays False,
+        ' so that path returns an empty string without calling the service.
         If Not IvaRegistrado Then
             MessageBox.Show("Por algun motivo la factura que desea realizar no tiene registrado su impuesto correspondiente", "SAF", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return ""
@@ -70,6 +70,7 @@ Public Class clsGenerar
 ' Reached only through On Error. xmlString is never assigned, so any failure returns Nothing after
 ' the message box.
 L0:
+        If cn IsNot Nothing Then cn.Close()
         MsgBox("error" + Err.Description, MsgBoxStyle.Critical)
         Return xmlString
     End Function
@@ -150,7 +151,7 @@ L0:
             domicilioFiscal.referencia = ""
             ' The place of issue is the issuer's localidad column, which holds the state value.
             cws.lugarExpedicion = dt.Rows(0).Item("localidad").ToString().Trim()
-            Dim i As Integer = 1
+            Dim i As Integer = 0
             Dim regimen(0 To i) As RegimenFiscal
             Dim rf As New RegimenFiscal
             rf.regimen = dt.Rows(0).Item("regimen").ToString().Trim()
@@ -207,6 +208,8 @@ L0:
             domicilio = New TUbicacion
             domicilio.calle = dt.Rows(0).Item("calle").ToString().Trim()
             domicilio.noExterior = dt.Rows(0).Item("noExterior").ToString().Trim()
+            domicilio.noInterior = dt.Rows(0).Item("noInterior").ToString().Trim()
+            domicilio.colonia = dt.Rows(0).Item("colonia").ToString().Trim()
             domicilio.localidad = dt.Rows(0).Item("localidad").ToString().Trim()
             domicilio.referencia = "Sin Referencia"
             domicilio.municipio = dt.Rows(0).Item("municipio").ToString().Trim()
@@ -236,7 +239,7 @@ L0:
         cn.Close()
         If ds.Tables.Item("Conceptos").Rows.Count > 0 Then
             dt = ds.Tables.Item("Conceptos")
-            Dim i As Integer = 1
+            Dim i As Integer = 0
             Dim conceptosArr(0 To i) As Concepto
             Dim conc As New Concepto
             conc.noIdentificacion = dt.Rows(0).Item("Nom").ToString().Trim()
@@ -273,9 +276,9 @@ L0:
             dt = ds.Tables.Item("Impuestos")
             Dim tras As New Traslado
             Dim imp As New Impuestos
-            ' Both totals are sent as 0 rather than the sum of the transfers.
+            ' Nothing is retained, and the single VAT transfer is the transferred total.
             imp.totalImpuestosRetenidos = 0
-            imp.totalImpuestosTrasladados = 0
+            imp.totalImpuestosTrasladados = CDbl(dt.Rows(0).Item("importe").ToString())
             Dim i As Integer = 0
             ' (0 To 0) creates exactly one element, the single VAT transfer.
             Dim trasladoArr(0 To i) As Traslado

@@ -30,6 +30,10 @@ Public Class FacturacionCFDIPruebas
         Assert.Contains("<cfdi:Receptor rfc=""BBB020202BBB"" nombre=""CLIENTE UNO SA"">", xml)
         Assert.Contains("descripcion=""PUBLICACION DE EDICTO"" valorUnitario=""1000"" importe=""1000""", xml)
         Assert.Contains("<cfdi:Traslado impuesto=""IVA"" tasa=""16"" importe=""160"" />", xml)
+        Assert.Contains("totalImpuestosTrasladados=""160""", xml)
+        Assert.Contains("colonia=""CENTRO""", xml.Substring(xml.IndexOf("<cfdi:Receptor")))
+        Assert.Equal(1, Text.RegularExpressions.Regex.Matches(xml, "<cfdi:Concepto ").Count)
+        Assert.Equal(1, Text.RegularExpressions.Regex.Matches(xml, "<cfdi:RegimenFiscal").Count)
         Assert.Contains("tfd:TimbreFiscalDigital", xml)
         Assert.True(SelladoPACPruebas.SelloVerifica(xml, xslt))
         Assert.Equal(antes - 1, cfdi.ObtenerFoliosRestantes(serie, "CLIENTE1"))
@@ -68,5 +72,6 @@ Public Class FacturacionCFDIPruebas
         Assert.Contains("serie=""" & serie & """ folio=""12""", segundo)
         Assert.Contains("subTotal=""1000""", segundo)
         Assert.Contains("importe=""160""", segundo)
+        Assert.Equal("", cfdi.GeneraXML(40, sas.Conexion, xslt, "D", "1", "30", True, "CLIENTE1"))
     End Sub
 End Class
