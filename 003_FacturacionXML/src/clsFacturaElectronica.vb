@@ -14,8 +14,8 @@ Imports System.Security.Cryptography
 <System.Runtime.InteropServices.ProgId("clsFacturaElectronica_NET.clsFacturaElectronica")> Public Class clsFacturaElectronica
 
     ''' <summary>
-    ''' These fields carry state between the private steps of one GeneraXML call. xml is replaced at
-    ''' the start of every call, but IvaRegistrado is not reset.
+    ''' These fields carry state between the private steps of one GeneraXML call. xml is replaced and
+    ''' IvaRegistrado is reset at the start of every call.
     ''' </summary>
     Dim xml As GenerarXML.clsGenerarXML
     ''' <summary>
@@ -46,6 +46,7 @@ Imports System.Security.Cryptography
         On Error GoTo ManejoError
 
         xml = New GenerarXML.clsGenerarXML
+        IvaRegistrado = False
 
         txtFac = idFactura
         txtSerie = idSerie
@@ -71,9 +72,8 @@ Imports System.Security.Cryptography
             Call ImpuestosDirecto()
         End If
 
-        ' IvaRegistrado is set only inside the tax loops. If no tax row is found it keeps its
-        ' earlier value, which is False on a new instance, so this returns an empty string before
-        ' sealing or saving.
+        ' IvaRegistrado is set only inside the tax loops. If no tax row is found it stays False, so
+        ' this returns an empty string before sealing or saving.
         If IvaRegistrado = False Then
             MessageBox.Show("Por algun motivo la factura que desea realizar no tiene registrado su impuesto correspondiente", "SAF", MessageBoxButtons.OK, MessageBoxIcon.Error)
             GeneraXML = ""

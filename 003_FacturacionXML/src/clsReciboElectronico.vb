@@ -93,6 +93,7 @@ L0:
             Next
         End If
         xml.CrearNodoComprobante(nodos)
+        Conn.Close()
     End Sub
 
 
@@ -180,7 +181,7 @@ L0:
         If Not Rst.EOF Then
             nodos = New GenerarXML.clsNNodos
             For i = 0 To Rst.Fields.Count - 1
-                If Len(Trim(Rst.Fields(i).Value)) > 0 Then
+                If Len(Trim(Convert.ToString(Rst.Fields(i).Value))) > 0 Then
                     nombre = Rst.Fields(i).Name
                     valor = Rst.Fields(i).Value
                     nodos.Add(nombre, valor)
@@ -190,6 +191,7 @@ L0:
         End If
 
         xml.CrearNodoEmisor(arrnodos)
+        Conn.Close()
     End Sub
     ''' <summary>
     ''' Client id 0 means the general public: the RFC comes from the receipt itself, the name is
@@ -197,7 +199,7 @@ L0:
     ''' all.
     ''' </summary>
     Private Sub Receptor()
-        Dim idCliente As Short
+        Dim idCliente As Integer
         Dim Conn As ADODB.Connection
         Dim arrnodos As GenerarXML.clsArrayNodos
         Dim nodos As GenerarXML.clsNNodos
@@ -214,7 +216,6 @@ L0:
         Rst = New ADODB.Recordset
         Rst.Open(SQL, Conn, 2, 3)
         If Not Rst.EOF Then
-            ' Assigned to a Short, so client ids above 32767 raise an error.
             idCliente = Rst.Fields(0).Value
 
             If idCliente = 0 Then
@@ -223,7 +224,7 @@ L0:
                     "from TBL_RECIBO F where F.idRecibo = " & Trim(txtFac)
             Else
                 SQL = "Select RTRIM(rfcCli) AS rfc, " & _
-                    " RTRIM(nombreCli) + RTRIM(apPaternoCli) + RTRIM(apMaternoCli) + RTRIM(razonSocialNomCli) AS nombre " & _
+                    " LTRIM(RTRIM(RTRIM(nombreCli) + ' ' + RTRIM(apPaternoCli) + ' ' + RTRIM(apMaternoCli) + ' ' + RTRIM(razonSocialNomCli))) AS nombre " & _
                     "from dbo.TBL_FACT_CLIENTE where idCliente =" & Trim(idCliente)
             End If
 
@@ -263,6 +264,7 @@ L0:
 
             xml.CrearNodoReceptor(arrnodos)
         End If
+        Conn.Close()
     End Sub
     Private Sub Conceptos()
         Dim Conn As ADODB.Connection
@@ -302,6 +304,7 @@ L0:
         If arrnodos.UBoundNodos() > 0 Then
             xml.CrearNodoConceptos(arrnodos)
         End If
+        Conn.Close()
     End Sub
     Private Sub Impuestos()
         Dim Conn As ADODB.Connection
@@ -392,6 +395,7 @@ L0:
         If arrnodos.UBoundNodos() > 0 Then
             xml.CrearNodoImpuestos(arrnodos)
         End If
+        Conn.Close()
     End Sub
     ''' <summary>
     ''' Without certificate data only a message is shown. GeneraXML still goes on to save and return
@@ -422,5 +426,6 @@ L0:
             MsgBox("Error en los datos del Sello y Certificado del Emisor", MsgBoxStyle.Critical, "Factura Electronica")
 
         End If
+        Conn.Close()
     End Sub
 End Class

@@ -9,7 +9,7 @@ Public Class Form1
         ' Replace is case-sensitive, so if the executable is not named exactly SelladoPAC.EXE the
         ' path comes back unchanged.
         xslt = Application.ExecutablePath.Replace("SelladoPAC.EXE", "cadenaoriginal_3_2.xslt")
-        XMLini = Application.ExecutablePath.Replace("SelladoPAC.EXE", "1.xml")
+        XMLini = Application.ExecutablePath.Replace("SelladoPAC.EXE", "")
         XMLini = XMLini & Serie & ".xml"
 
         ' The same server appears twice, in SqlClient syntax here and in OLE DB syntax with a

@@ -28,7 +28,7 @@ Public Class clsFacturaElectronica
     Private PATH_XSLT As String
 
     ''' <summary>
-    ''' This is instance state that persists across calls on the same instance.
+    ''' Reset at the start of every GeneraXML call.
     ''' </summary>
     Private IvaRegistrado As Boolean
     Private BlnFacturaDirecta As Boolean
@@ -100,9 +100,9 @@ Public Class clsFacturaElectronica
         ' "<uuid>".
         Dim sellorecuperado As String = Replace(Replace(s, ": SUCCESS", ""), ",", "")
 
-        ' The local record is marked as canceled only when the service echoes the same UUID.
-        ' Otherwise the function returns False, the default for Boolean.
-        If sellorecuperado = UUID Then
+        ' The local record is marked as canceled only when a UUID was found and the service echoes
+        ' it. Otherwise the function returns False, the default for Boolean.
+        If UUID <> "" And sellorecuperado = UUID Then
             Dim addrowcanceled As Integer = CancelarCFDITA.Cancelar(noFactura, UUID)
             CancelarSellado = True
         End If
@@ -118,6 +118,7 @@ Public Class clsFacturaElectronica
     Public Function GeneraXML(ByRef idFactura As Short, ByRef conexion As String, ByRef pathXSLT As String, ByRef idSerie As String, ByRef idOficina As String, ByRef id_Cliente As String, ByRef FacturaDirecta As Boolean, ByVal id As Integer, ByRef conexionSQL As String, Optional ByRef ruta As String = "") As String
         ' A new builder per call, so nodes from an earlier invoice are not carried over.
         xml = New clsGenerarXML
+        IvaRegistrado = False
 
         '---------------------Iniciar propiedades--------------
         Me.txtFac = idFactura
@@ -146,15 +147,14 @@ Public Class clsFacturaElectronica
             ImpuestosDirecto()
         End If
 
-        ' IvaRegistrado is set only inside the tax loops. If no tax row is found, it keeps its
-        ' value from the previous call on this instance, or False on a new one.
+        ' IvaRegistrado is set only inside the tax loops. If no tax row is found, it stays False.
         If IvaRegistrado = False Then
             MessageBox.Show("Por algun motivo la factura que desea realizar no tiene registrado su impuesto correspondiente", "SAF", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return ""
         End If
 
-        ' Signing must come after every node has been added. It also loads Cer, key and pwd, which
-        ' generate_invoice sends below.
+        ' Signing must come after every node has been added. It also loads Cer, key and pwd; the
+        ' contents of the Cer and key files are sent as Base64 by generate_invoice below.
         GenerarSello()
 
         ' GuardarXML returns "OK" on success and an error text otherwise.
@@ -188,7 +188,7 @@ Public Class clsFacturaElectronica
         service.Login = login
         Dim response = New Object
 
-        response = service.generate_invoice(xml2, 1, 1, Cer, key, pwd)
+        response = service.generate_invoice(xml2, 1, 1, ConvertirBase64(Cer), ConvertirBase64(key), pwd)
 
         ' A successful response looks like "SUCCESS: CFDI CREADO EXITOSAMENTE: " followed by the
         ' address of the stamped XML. Removing both prefixes and every space leaves only that
@@ -220,9 +220,8 @@ Public Class clsFacturaElectronica
                 ' Fact1.xml is a fixed file in the startup folder. Every invoice overwrites it,
                 ' and LeerXmlCFDI reads it back, so two runs from the same folder share one file.
                 CrearXml(sello)
-                ' ruta is required on this path. With its default empty value File.Copy throws,
-                ' and there is no error handling here to catch it.
-                File.Copy(Application.StartupPath + "\Fact1.xml", ruta, True)
+                ' The copy to ruta is made only when the caller gives one.
+                If ruta <> "" Then File.Copy(Application.StartupPath + "\Fact1.xml", ruta, True)
 
 
                 CFDITA.url(Replace(Replace(response, "SUCCESS: ", ""), "CFDI CREADO EXITOSAMENTE: ", ""), id)
@@ -235,7 +234,7 @@ Public Class clsFacturaElectronica
                 ruta2 = ruta2.Replace("SelladoPAC.dll", "")
 
 
-                File.Copy(Application.StartupPath + "\Fact1.xml", ruta, True)
+                If ruta <> "" Then File.Copy(Application.StartupPath + "\Fact1.xml", ruta, True)
 
                 str = LeerXmlCFDI(sello, pathXSLT)
                 CFDITA.GUARDARTIMBRADO(response, str(7).Trim, str(3).Trim, str(1).Trim, str(2).Trim, str(0).Trim, id)

@@ -308,7 +308,7 @@ Err_nodoconceptos:
 
         'Crea nodo de toTraslado solo para Mexico
 
-        If impT > 0 Or (impT = 0 And getValorXML(ComprobanteXML, "cfdi:Receptor", "rfc") <> "XEXX010101000" And getValorXML(ComprobanteXML, "Receptor", "rfc") <> "XAXX010101000") Then
+        If impT > 0 Or (impT = 0 And getValorXML(ComprobanteXML, "cfdi:Receptor", "rfc") <> "XEXX010101000" And getValorXML(ComprobanteXML, "cfdi:Receptor", "rfc") <> "XAXX010101000") Then
             NodoImpuestos.setAttribute("totalImpuestosTrasladados", impT)
             ' The zero retained total is written only together with Traslados.
             If impR = 0 Then
@@ -317,7 +317,7 @@ Err_nodoconceptos:
             NodoImpuestos.appendChild(NodoTraslados)
         End If
         ' Impuestos is left out entirely when neither branch above wrote anything.
-        If impT > 0 Or (impT = 0 And getValorXML(ComprobanteXML, "cfdi:Receptor", "rfc") <> "XEXX010101000" And getValorXML(ComprobanteXML, "Receptor", "rfc") <> "XAXX010101000") Or impR > 0 Then
+        If impT > 0 Or (impT = 0 And getValorXML(ComprobanteXML, "cfdi:Receptor", "rfc") <> "XEXX010101000" And getValorXML(ComprobanteXML, "cfdi:Receptor", "rfc") <> "XAXX010101000") Or impR > 0 Then
             ComprobanteXML.appendChild(NodoImpuestos)
         End If
 

@@ -90,6 +90,7 @@ l0:
             Next
         End If
         xml.CrearNodoComprobante(nodo)
+        conn.Close()
     End Sub
 
     ''' <summary>
@@ -169,13 +170,14 @@ l0:
         If rs.EOF = False Then
             nodo = New clsNNodos
             For i As Int16 = 0 To rs.Fields.Count - 1
-                If Len(Trim(CType(rs.Fields(i).Value, String))) > 0 Then
+                If Len(Trim(Convert.ToString(rs.Fields(i).Value))) > 0 Then
                     nodo.Add(rs.Fields(i).Name, CType(rs.Fields(i).Value, String))
                 End If
             Next
             arrayNodos.Add("ExpedidoEn", nodo)
         End If
         xml.CrearNodoEmisor(arrayNodos)
+        conn.Close()
     End Sub
 
     ''' <summary>
@@ -186,13 +188,11 @@ l0:
         Dim conn As ADODB.Connection = Abrir_Conexion()
         Dim arrayNodos As New clsArrayNodos
         Dim nodo As clsNNodos
-        Dim idcliente As Int16
+        Dim idcliente As Integer
         Dim strSql As String = "Select idClienteRec from TBL_RECIBO F where F.idRecibo = " + Trim(txtFac)
         Dim rs As New ADODB.Recordset
         rs.Open(strSql, conn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.EOF = False Then
-            ' The id is held in Int16, so values beyond 32767 raise an overflow that ends in the
-            ' GeneraXML error handler.
             idcliente = rs.Fields(0).Value
             If idcliente = 0 Then
                 strSql = "Select RTRIM(rfcCliente) AS rfc, " & _
@@ -200,7 +200,7 @@ l0:
                 " from TBL_RECIBO F where F.idRecibo = " + Trim(txtFac)
             Else
                 strSql = "Select RTRIM(rfcCli) AS rfc, " & _
-                " RTRIM(nombreCli) + RTRIM(apPaternoCli) + RTRIM(apMaternoCli) + RTRIM(razonSocialNomCli) AS nombre" & _
+                " LTRIM(RTRIM(RTRIM(nombreCli) + ' ' + RTRIM(apPaternoCli) + ' ' + RTRIM(apMaternoCli) + ' ' + RTRIM(razonSocialNomCli))) AS nombre" & _
                 " from dbo.TBL_FACT_CLIENTE where idCliente =" + Trim(idcliente)
             End If
             rs = New ADODB.Recordset
@@ -241,6 +241,7 @@ l0:
             ' When the receipt row is missing, no Receptor node is created at all.
             xml.CrearNodoReceptor(arrayNodos)
         End If
+        conn.Close()
     End Sub
 
 
@@ -275,6 +276,7 @@ l0:
         If arrayNodos.UBoundNodos > 0 Then
             xml.CrearNodoConceptos(arrayNodos)
         End If
+        conn.Close()
     End Sub
 
     Private Sub Impuestos()
@@ -359,6 +361,7 @@ l0:
         If arrayNodos.UBoundNodos > 0 Then
             xml.CrearNodoImpuestos(arrayNodos)
         End If
+        conn.Close()
     End Sub
 
     ''' <summary>
@@ -382,6 +385,7 @@ l0:
             ' the document.
             MsgBox("Error en los datos del Sello y Certificado del Emisor", MsgBoxStyle.Critical, "Factura Electronica")
         End If
+        conn.Close()
     End Sub
 
 End Class

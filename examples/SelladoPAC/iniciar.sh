@@ -30,7 +30,7 @@ $SQLX "$CN" ExecuteQuerySet "$(sed "s|@CER|$D/emisor.cer|; s|@KEY|$D/emisor.key|
 
 # Un CFDI timbrado por el PAC en las dos direcciones de caché que nombra Form1
 DOC='&lt;cfdi:Comprobante xmlns:cfdi="http://www.sat.gob.mx/cfd/3" version="3.2" fecha="2024-03-01T09:00:00" tipoDeComprobante="ingreso" formaDePago="Pago en una sola exhibicion" subTotal="500.00" total="580.00" metodoDePago="EFECTIVO" LugarExpedicion="Oaxaca" serie="D" folio="11" noCertificado="30001000000200001424" certificado="MIIB" sello="AAAA"&gt;&lt;cfdi:Emisor rfc="AAA010101AAA"/&gt;&lt;cfdi:Receptor rfc="BBB020202BBB"/&gt;&lt;/cfdi:Comprobante&gt;'
-RESP=$(curl -s http://127.0.0.1:8096/admin/webService.php -H 'Content-Type: text/xml' -d "<s:Envelope xmlns:s=\"http://schemas.xmlsoap.org/soap/envelope/\"><s:Header><Login><soapusername>usuario</soapusername><soappassword>secreto</soappassword></Login></s:Header><s:Body><generate_invoice><document>$DOC</document></generate_invoice></s:Body></s:Envelope>")
+RESP=$(curl -s http://127.0.0.1:8096/admin/webService.php -H 'Content-Type: text/xml' -d "<s:Envelope xmlns:s=\"http://schemas.xmlsoap.org/soap/envelope/\"><s:Header><Login><soapusername>usuario</soapusername><soappassword>secreto</soappassword></Login></s:Header><s:Body><generate_invoice><document>$DOC</document><cer>$(base64 -w0 "$D/emisor.cer")</cer></generate_invoice></s:Body></s:Envelope>")
 ARCHIVO=$(echo "$RESP" | grep -o 'weboutput[0-9a-f]*\.xml' | head -1)
 cp "$D/pac/$ARCHIVO" "$D/pac/weboutput9864bb3c81e3c685a6412bfb71a4c179.xml"
 cp "$D/pac/$ARCHIVO" "$D/pac/weboutput741058a5bdf23ba5f77ccf212059cd53.xml"

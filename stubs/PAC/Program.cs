@@ -1,10 +1,11 @@
 // Sustituto del servicio de timbrado del PAC que llama 006 (SOAP rpc invoice_webservice, encabezado Login) y de
-// su caché de XML timbrados. generate_invoice y generate_payroll revisan el encabezado Login y que el documento
-// sea un CFDI 3.2 sellado, le agregan cfdi:Complemento/tfd:TimbreFiscalDigital (UUID nuevo, FechaTimbrado,
-// selloCFD, noCertificadoSAT y selloSAT, firma SHA-1/RSA del sustituto sobre la cadena del timbre), guardan el
-// XML en la carpeta de caché y responden "SUCCESS: CFDI CREADO EXITOSAMENTE: <dirección>"; GET
-// /admin/cache/<archivo> entrega cualquier archivo de esa carpeta. cancel_invoice responde "<uuid>: SUCCESS" para
-// un UUID timbrado aquí y no cancelado; en otro caso, un texto de error.
+// su caché de XML timbrados. generate_invoice y generate_payroll revisan el encabezado Login, que cer sea un
+// certificado en Base64 y que el documento sea un CFDI 3.2 sellado, le agregan
+// cfdi:Complemento/tfd:TimbreFiscalDigital (UUID nuevo, FechaTimbrado, selloCFD, noCertificadoSAT y selloSAT,
+// firma SHA-1/RSA del sustituto sobre la cadena del timbre), guardan el XML en la carpeta de caché y responden
+// "SUCCESS: CFDI CREADO EXITOSAMENTE: <dirección>"; GET /admin/cache/<archivo> entrega cualquier archivo de esa
+// carpeta. cancel_invoice responde "<uuid>: SUCCESS" para un UUID timbrado aquí y no cancelado; en otro caso,
+// un texto de error.
 // Uso: mono PAC.exe [puerto=8096] [carpeta de caché=./cache]
 using System;
 using System.IO;
@@ -66,7 +67,7 @@ namespace SustitutoPAC
             {
                 if (usuario == "" || contrasena == "") respuesta = "ERROR: Usuario o contraseña del PAC no proporcionados";
                 else if (operacion.LocalName == "cancel_invoice") respuesta = Cancelar(Valor(operacion, "uuid"));
-                else if (operacion.LocalName == "generate_invoice" || operacion.LocalName == "generate_payroll") respuesta = Timbrar(Valor(operacion, "document"));
+                else if (operacion.LocalName == "generate_invoice" || operacion.LocalName == "generate_payroll") respuesta = Timbrar(Valor(operacion, "document"), Valor(operacion, "cer"));
                 else respuesta = "ERROR: Operación desconocida " + operacion.LocalName;
             }
             string xml = "<?xml version=\"1.0\" encoding=\"utf-8\"?><SOAP-ENV:Envelope xmlns:SOAP-ENV=\"http://schemas.xmlsoap.org/soap/envelope/\" " +
@@ -92,8 +93,10 @@ namespace SustitutoPAC
             return n == null ? "" : n.InnerText.Trim();
         }
 
-        static string Timbrar(string documento)
+        static string Timbrar(string documento, string cer)
         {
+            try { new System.Security.Cryptography.X509Certificates.X509Certificate2(Convert.FromBase64String(cer)); }
+            catch (Exception) { return "ERROR: El certificado (cer) no es un archivo .cer en Base64"; }
             XmlDocument cfdi = new XmlDocument();
             try { cfdi.LoadXml(documento); }
             catch (XmlException ex) { return "ERROR: El documento no es XML: " + ex.Message; }

@@ -36,9 +36,13 @@ Public Class FacturacionXMLPruebas
 
     <Fact>
     Public Sub FacturaSinImpuestoDevuelveVacio()
+        Dim factura As New clsFacturaElectronica()
+        Assert.Contains("sello=", factura.GeneraXML(12, sas.ConexionADO, xslt, "D", "1", "30", False, Path.Combine(sas.Carpeta, "con.xml")))
+        ' Con otro cliente la consulta del impuesto no da fila.
+        Assert.Equal("", factura.GeneraXML(12, sas.ConexionADO, xslt, "D", "1", "99", False, Path.Combine(sas.Carpeta, "sin.xml")))
         sas.Ejecutar("UPDATE ORDEN_TRABAJO_FACTURACION_DETALLES SET IVA = 0 WHERE ID = 1314")
 
-        Assert.Equal("", New clsFacturaElectronica().GeneraXML(12, sas.ConexionADO, xslt, "D", "1", "30", False, Path.Combine(sas.Carpeta, "sin.xml")))
+        Assert.Equal("", factura.GeneraXML(12, sas.ConexionADO, xslt, "D", "1", "30", False, Path.Combine(sas.Carpeta, "sin.xml")))
         Assert.Contains(avisos.Mensajes, Function(m) m.Contains("no tiene registrado su impuesto"))
         Assert.False(File.Exists(Path.Combine(sas.Carpeta, "sin.xml")))
     End Sub
@@ -52,6 +56,11 @@ Public Class FacturacionXMLPruebas
         Assert.Empty(avisos.Mensajes)
         Assert.Contains("<cfdi:Retencion impuesto=""ISR"" importe=""100.00""", xml)
         Assert.Contains("<cfdi:Traslado impuesto=""IVA"" tasa=""16"" importe=""160.00""", xml)
+        Assert.Contains("nombre=""ANA LOPEZ DIAZ""", xml)
         Assert.True(SelladoPACPruebas.SelloVerifica(xml, xslt))
+
+        ' Una caja de una sucursal sin fila: ExpedidoEn sin datos y el recibo se sella.
+        sas.Ejecutar("UPDATE TBL_FACT_CAJA SET idSucursal = 5")
+        Assert.True(SelladoPACPruebas.SelloVerifica(New clsReciboElectronico().GeneraXML(900, sas.ConexionADO, xslt, Path.Combine(sas.Carpeta, "recibo5.xml")), xslt))
     End Sub
 End Class

@@ -44,7 +44,7 @@ Public Class SelladoPACPruebas
 
     <Fact>
     Public Sub GeneraXMLTimbraLaFacturaDirectaConSuImpuesto()
-        Dim timbrado As String = New clsFacturaElectronica().GeneraXML(40, sas.ConexionADO, xslt, "D", "1", "30", True, 0, sas.Conexion, Path.Combine(sas.Carpeta, "directa.xml"))
+        Dim timbrado As String = New clsFacturaElectronica().GeneraXML(40, sas.ConexionADO, xslt, "D", "1", "30", True, 0, sas.Conexion)
 
         Assert.Empty(avisos.Mensajes)
         Assert.Contains("<cfdi:Traslado impuesto=""IVA"" tasa=""16.00"" importe=""80.00""", timbrado)
@@ -60,6 +60,12 @@ Public Class SelladoPACPruebas
         Assert.Equal("", New clsFacturaElectronica().GeneraXML(13, sas.ConexionADO, xslt, "E", "1", "30", False, 1315, sas.Conexion, Path.Combine(sas.Carpeta, "sin.xml")))
         Assert.Contains(avisos.Mensajes, Function(m) m.Contains("no tiene registrado su impuesto"))
         Assert.Equal(0, CInt(sas.Valor("SELECT COUNT(*) FROM FACTURAS_CFDI")))
+
+        ' La misma instancia tras una factura timbrada; con otro cliente la consulta del impuesto no da fila.
+        Dim factura As New clsFacturaElectronica()
+        Assert.Contains("tfd:TimbreFiscalDigital", factura.GeneraXML(12, sas.ConexionADO, xslt, "D", "1", "30", False, 1314, sas.Conexion, Path.Combine(sas.Carpeta, "factura.xml")))
+        Assert.Equal("", factura.GeneraXML(12, sas.ConexionADO, xslt, "D", "1", "99", False, 1314, sas.Conexion, Path.Combine(sas.Carpeta, "sin.xml")))
+        Assert.Equal(1, CInt(sas.Valor("SELECT COUNT(*) FROM FACTURAS_CFDI")))
     End Sub
 
     <Fact>
@@ -68,6 +74,15 @@ Public Class SelladoPACPruebas
         Dim factura As New clsFacturaElectronica()
 
         Assert.False(factura.CancelarSellado(sas.Conexion, "D", "99", "30"))
+        ' Sin fila que cancelar y con el PAC fuera de alcance.
+        Dim ajustes = CType(GetType(clsFacturaElectronica).Assembly.GetType("SelladoPAC.My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
+        Dim url As String = CStr(ajustes("URLPAC"))
+        ajustes("URLPAC") = "http://127.0.0.1:1/"
+        Try
+            Assert.False(factura.CancelarSellado(sas.Conexion, "D", "98", "30"))
+        Finally
+            ajustes("URLPAC") = url
+        End Try
         Assert.True(factura.CancelarSellado(sas.Conexion, "D", "12", "30"))
         Assert.True(CBool(sas.Valor("SELECT CANCELADA FROM ORDEN_TRABAJO_FACTURACION_DETALLES WHERE ID = 1314")))
         Assert.False(factura.CancelarSellado(sas.Conexion, "D", "12", "30"))
@@ -112,7 +127,27 @@ Public Class SelladoPACPruebas
         Assert.Contains("<cfdi:Retencion impuesto=""ISR"" importe=""100.00""", xml)
         Assert.Contains("<cfdi:Retencion impuesto=""IVA"" importe=""106.67""", xml)
         Assert.Contains("<cfdi:Traslado impuesto=""IVA"" tasa=""16"" importe=""160.00""", xml)
+        Assert.Contains("nombre=""ANA LOPEZ DIAZ""", xml)
         Assert.True(SelloVerifica(xml, xslt))
+
+        ' Una caja de una sucursal sin fila: ExpedidoEn sin datos y el recibo se sella.
+        sas.Ejecutar("UPDATE TBL_FACT_CAJA SET idSucursal = 5")
+        Assert.True(SelloVerifica(New clsReciboElectronico().GeneraXML(900, sas.ConexionADO, xslt, Path.Combine(sas.Carpeta, "recibo5.xml")), xslt))
+    End Sub
+
+    <Fact>
+    Public Sub SinTrasladosNiTotalesParaElPublicoEnGeneral()
+        Dim xml As New clsGenerarXML()
+        Dim receptor As New clsNNodos()
+        receptor.Add("rfc", "XAXX010101000")
+        Dim nodos As New clsArrayNodos()
+        nodos.Add("Receptor", receptor)
+        xml.CrearNodoComprobante(New clsNNodos())
+        xml.CrearNodoReceptor(nodos)
+        xml.CrearNodoImpuestos(New clsArrayNodos())
+
+        Assert.DoesNotContain("cfdi:Traslados", xml.getXML())
+        Assert.DoesNotContain("totalImpuestosTrasladados", xml.getXML())
     End Sub
 
     <Fact>
