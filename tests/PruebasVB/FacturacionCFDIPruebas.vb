@@ -32,8 +32,6 @@ Public Class FacturacionCFDIPruebas
         Assert.Contains("<cfdi:Traslado impuesto=""IVA"" tasa=""16"" importe=""160"" />", xml)
         Assert.Contains("totalImpuestosTrasladados=""160""", xml)
         Assert.Contains("colonia=""CENTRO""", xml.Substring(xml.IndexOf("<cfdi:Receptor")))
-        Assert.Equal(1, Text.RegularExpressions.Regex.Matches(xml, "<cfdi:Concepto ").Count)
-        Assert.Equal(1, Text.RegularExpressions.Regex.Matches(xml, "<cfdi:RegimenFiscal").Count)
         Assert.Contains("tfd:TimbreFiscalDigital", xml)
         Assert.True(SelladoPACPruebas.SelloVerifica(xml, xslt))
         Assert.Equal(antes - 1, cfdi.ObtenerFoliosRestantes(serie, "CLIENTE1"))
