@@ -3,7 +3,7 @@ using ActivacionesBRARAVAN;
 
 namespace Activacion
 {
-    // Ejemplo de 004: crea clsActivar para el producto dado, verifica el sistema, intenta activarlo con la
+    // Ejemplo de ActivacionesBRARAVAN: crea clsActivar para el producto dado, verifica el sistema, intenta activarlo con la
     // clave dada e imprime getError() después de cada paso.
     // Uso: Activacion.exe <idProducto> <nombreProducto> <claveEncriptacion> <clavePersistente> <claveActivacion>
     class Program

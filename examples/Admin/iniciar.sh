@@ -12,4 +12,4 @@ SQL=$!
 trap 'kill $SQL' EXIT
 # Espera a que el sustituto escuche.
 for _ in $(seq 1 100); do (echo > /dev/tcp/127.0.0.1/1433) 2>/dev/null && break; sleep 0.2; done
-mono 007_Admin/src/bin/Debug/net48/Admin.exe
+mono src/Admin/bin/Debug/net48/Admin.exe

@@ -3,7 +3,7 @@ using BRARAVAN.AdministracionInterface;
 
 namespace ConsultaPermisos
 {
-    // Ejemplo de 008: dice si el usuario entra al sistema y qué permite el objeto.
+    // Ejemplo de BRARAVAN.AdministracionInterface: dice si el usuario entra al sistema y qué permite el objeto.
     // Uso: ConsultaPermisos.exe <conexión> <usuario> <contraseña> <sistema> <objeto>
     class Program
     {

@@ -1,4 +1,4 @@
--- Datos de ejemplo con las tablas de Administracion.construirBD (007) que lee 008.
+-- Datos de ejemplo con las tablas de Administracion.construirBD de Admin que lee BRARAVAN.AdministracionInterface.
 CREATE TABLE Grupo (idGrupo VARCHAR(100) NOT NULL, Descripcion TEXT NULL, PRIMARY KEY(idGrupo));
 CREATE TABLE Sistema (idSistema VARCHAR(100) NOT NULL, Descripcion TEXT NULL, PRIMARY KEY(idSistema));
 CREATE TABLE Usuario (idUsuario VARCHAR(100) NOT NULL, Grupo_idGrupo VARCHAR(100) NOT NULL, Pasword VARCHAR(100) NOT NULL, PRIMARY KEY(idUsuario), FOREIGN KEY(Grupo_idGrupo) REFERENCES Grupo(idGrupo));

@@ -5,7 +5,7 @@ using BasedeDatos;
 
 namespace ConsultaSql
 {
-    // Ejemplo de 002: ejecuta una sentencia con el método de SqlServer indicado e imprime el resultado.
+    // Ejemplo de BasedeDatos: ejecuta una sentencia con el método de SqlServer indicado e imprime el resultado.
     // Uso: ConsultaSql.exe <conexión> <método> <sentencia> [tabla | nombreProcedimiento]
     //   métodos: ExecuteQueryGet, ExecuteQueryGetReader, ExecuteQueryGetString, ExecuteQuerySet,
     //            ExecuteQueryUpdate (duplica la columna numérica indicada en cada fila de la tabla y guarda),

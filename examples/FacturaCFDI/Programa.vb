@@ -1,4 +1,4 @@
-' Ejemplo de 009: genera el CFDI de una factura con el servicio de timbrado e imprime el XML, los folios que
+' Ejemplo de FacturacionCFDI: genera el CFDI de una factura con el servicio de timbrado e imprime el XML, los folios que
 ' quedan, el XML que guarda el servicio, su verificación, la cancelación y la verificación después de cancelar.
 ' Uso: FacturaCFDI.exe <conexión> <número> <serie> <oficina> <cliente> <código> <xslt>
 Module Programa

@@ -1,4 +1,4 @@
-' Ejemplo de 003: genera y sella el CFD de una factura (normal o directa) o de un recibo, lo guarda en la ruta
+' Ejemplo de FacturacionXML: genera y sella el CFD de una factura (normal o directa) o de un recibo, lo guarda en la ruta
 ' dada e imprime el XML (y, de una factura, su cadena original).
 ' Uso: FacturaXML.exe factura <conexión ADO> <número> <serie> <oficina> <cliente> <normal|directa> <xslt> <salida>
 '      FacturaXML.exe recibo <conexión ADO> <número> <xslt> <salida>

@@ -1,4 +1,4 @@
--- Recibo de ejemplo para 003 (después de examples/SelladoPAC/datos.sql); @CER y @KEY son las rutas del certificado y la llave.
+-- Recibo de ejemplo para FacturacionXML (después de examples/SelladoPAC/datos.sql); @CER y @KEY son las rutas del certificado y la llave.
 INSERT INTO FACTURAS_DIRECTAS VALUES ('D', 40, '2024-03-06 11:00:00', 500, 80, '30', 1, '1');
 INSERT INTO TBL_CERTIFICADO VALUES (1, '@CER', '12345678a', '', '', '@KEY');
 INSERT INTO TBL_FACT_TIPODOCTO VALUES (1, 1, 1);

@@ -10,5 +10,5 @@ openssl x509 -in "$D/cert.pem" -outform DER -out "$D/emisor.cer"
 openssl pkcs8 -topk8 -in "$D/llave.pem" -outform DER -out "$D/emisor.key" -passout pass:12345678a
 CN="Data Source=127.0.0.1,1433;Initial Catalog=SAS;User ID=SAF;Password=SAF"
 SQLX="mono examples/ConsultaSql/bin/Debug/net48/ConsultaSql.exe"
-$SQLX "$CN" ExecuteQuerySet "$(cat 006_SelladoPAC/src/sas.sql)"
+$SQLX "$CN" ExecuteQuerySet "$(cat src/SelladoPAC/sas.sql)"
 $SQLX "$CN" ExecuteQuerySet "$(cat examples/SelladoPAC/datos.sql examples/FacturaXML/datos.sql | sed "s|@CER|$D/emisor.cer|; s|@KEY|$D/emisor.key|")"

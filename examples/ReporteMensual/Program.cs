@@ -4,7 +4,7 @@ using Braravan;
 
 namespace ReporteMensual
 {
-    // Ejemplo de 005: crea el reporte del mes en una carpeta y agrega las facturas de un archivo de texto.
+    // Ejemplo de Braravan: crea el reporte del mes en una carpeta y agrega las facturas de un archivo de texto.
     // Uso: ReporteMensual.exe <carpeta> <esquema> <rfcEmisor> <mmaaaa> <facturas.txt>
     // Cada línea del archivo: rfc;serie;folio;numeroAprobacion;dd/MM/yyyy HH:mm:ss;monto;impuesto;estado;efecto
     class Program

@@ -25,7 +25,7 @@ openssl pkcs8 -topk8 -in "$D/llave.pem" -outform DER -out "$D/emisor.key" -passo
 
 CN="Data Source=127.0.0.1,1433;Initial Catalog=SAS;User ID=SAF;Password=SAF"
 SQLX="mono examples/ConsultaSql/bin/Debug/net48/ConsultaSql.exe"
-$SQLX "$CN" ExecuteQuerySet "$(cat 006_SelladoPAC/src/sas.sql)" > /dev/null
+$SQLX "$CN" ExecuteQuerySet "$(cat src/SelladoPAC/sas.sql)" > /dev/null
 $SQLX "$CN" ExecuteQuerySet "$(sed "s|@CER|$D/emisor.cer|; s|@KEY|$D/emisor.key|" examples/SelladoPAC/datos.sql)" > /dev/null
 
 # Un CFDI timbrado por el PAC en las dos direcciones de caché que nombra Form1
@@ -35,4 +35,4 @@ ARCHIVO=$(echo "$RESP" | grep -o 'weboutput[0-9a-f]*\.xml' | head -1)
 cp "$D/pac/$ARCHIVO" "$D/pac/weboutput9864bb3c81e3c685a6412bfb71a4c179.xml"
 cp "$D/pac/$ARCHIVO" "$D/pac/weboutput741058a5bdf23ba5f77ccf212059cd53.xml"
 
-mono 006_SelladoPAC/src/bin/Debug/net48/SelladoPAC.EXE
+mono src/SelladoPAC/bin/Debug/net48/SelladoPAC.EXE

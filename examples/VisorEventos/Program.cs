@@ -3,7 +3,7 @@ using AxGdPicturePro5;
 
 namespace VisorEventos
 {
-    // Ejemplo de 001: crea AxGdViewer y AxGdViewerCnt sin mostrarlos, se suscribe a sus eventos y hace el
+    // Ejemplo de AxGdPicturePro5: crea AxGdViewer y AxGdViewerCnt sin mostrarlos, se suscribe a sus eventos y hace el
     // papel del control COM llamando a su multicaster; los manejadores cambian la tecla, la posición del
     // ratón, el menú y la lista de archivos, y el ejemplo imprime lo que el control recibe de vuelta.
     class Program

@@ -1,4 +1,4 @@
-' Sustituto de ADO (COM ADODB): Connection, Recordset, Fields y Field con los miembros que usan 003 y 006.
+' Sustituto de ADO (COM ADODB): Connection, Recordset, Fields y Field con los miembros que usan FacturacionXML y SelladoPAC.
 ' Pasa el trabajo a System.Data.SqlClient: la cadena OLE DB "Provider=SQLOLEDB.1;…" se abre sin su
 ' Provider y el Recordset lee todas las filas de la consulta al abrirse, con los nombres de columna tal cual.
 Imports System.Data.SqlClient

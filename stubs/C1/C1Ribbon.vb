@@ -1,6 +1,6 @@
 ' Sustituto de ComponentOne C1.Win.C1Ribbon: una cinta hecha con controles de Windows Forms. Cada RibbonTab es
 ' una pestaña (al elegirla lanza Select), cada RibbonGroup un cuadro con sus botones y cada RibbonButton un
-' botón que lanza Click. Solo los miembros que usa Admin (007).
+' botón que lanza Click. Solo los miembros que usa Admin.
 Imports System.ComponentModel
 
 Namespace C1.Win.C1Ribbon

@@ -1,5 +1,5 @@
 ' Sustituto de ComponentOne C1.Win.C1TrueDBGrid: una DataGridView que muestra la tabla asignada a DataSource,
-' con los miembros de diseño que usa Admin (007).
+' con los miembros de diseño que usa Admin.
 Imports System.Drawing.Printing
 
 Namespace C1.Win.C1TrueDBGrid

@@ -1,5 +1,5 @@
 // Sustituto de la biblioteca de tipos COM de GdPicture Pro 5: solo el enumerado RotateFlipType y las
-// interfaces de eventos __GdViewer y __GdViewerCnt que implementan los multicasters de 001.
+// interfaces de eventos __GdViewer y __GdViewerCnt que implementan los multicasters de AxGdPicturePro5.
 using System;
 
 namespace GdPicturePro5

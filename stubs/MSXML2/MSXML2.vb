@@ -1,5 +1,5 @@
-' Sustituto de MSXML 6.0 y 4.0 (COM MSXML2) sobre System.Xml, con los miembros que usan 006 (clsGenerarXML y
-' modGeneral.GetCadenaOriginal) y 003 a través de 006. Como MSXML, un elemento creado con createElement y
+' Sustituto de MSXML 6.0 y 4.0 (COM MSXML2) sobre System.Xml, con los miembros que usan SelladoPAC (clsGenerarXML y
+' modGeneral.GetCadenaOriginal) y FacturacionXML a través de SelladoPAC. Como MSXML, un elemento creado con createElement y
 ' prefijo toma su espacio de nombres del atributo xmlns:prefijo que se le pone después.
 Imports System.IO
 Imports System.Linq

@@ -1,4 +1,4 @@
-// Sustituto del servicio de timbrado del PAC que llama 006 (SOAP rpc invoice_webservice, encabezado Login) y de
+// Sustituto del servicio de timbrado del PAC que llama SelladoPAC (SOAP rpc invoice_webservice, encabezado Login) y de
 // su caché de XML timbrados. generate_invoice y generate_payroll revisan el encabezado Login, que cer sea un
 // certificado en Base64 y que el documento sea un CFDI 3.2 sellado, le agregan
 // cfdi:Complemento/tfd:TimbreFiscalDigital (UUID nuevo, FechaTimbrado, selloCFD, noCertificadoSAT y selloSAT,

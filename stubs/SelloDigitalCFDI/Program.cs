@@ -1,8 +1,8 @@
-// Sustituto del servicio SelloDigitalCFDI que llama 009 (SOAP document/literal, espacio de nombres
+// Sustituto del servicio SelloDigitalCFDI que llama FacturacionCFDI (SOAP document/literal, espacio de nombres
 // http://ws.cfdi.telvonia.com), en http://127.0.0.1:<puerto>/CFDI_SELLO32/services/SelloDigitalCFDI.
 // - generarCFDI(cws, codigo): arma un CFDI 3.2 con los datos del ComprobanteWSCFDI recibido y lo sella con el
 //   certificado y la llave de prueba que recibe al arrancar (hechos con openssl: .cer DER y .key PKCS#8 cifrado
-//   con contraseña): sello es la firma SHA-1/RSA de su cadena original (la hoja XSLT de 006,
+//   con contraseña): sello es la firma SHA-1/RSA de su cadena original (la hoja XSLT de SelladoPAC,
 //   cadenaoriginal_3_2.xslt), certificado el certificado en Base64 y noCertificado su número (la serie leída como
 //   texto). Lo timbra (tfd:TimbreFiscalDigital con UUID, FechaTimbrado, selloCFD, noCertificadoSAT y selloSAT, firma
 //   SHA-1/RSA del sustituto sobre la cadena del timbre, como el sustituto del PAC), lo guarda por serie y folio y

@@ -1,4 +1,4 @@
-// Sustituto del servidor de licencias que consulta 004 (clsLicencia y el servicio SOAP ServiciosBraravan).
+// Sustituto del servidor de licencias que consulta ActivacionesBRARAVAN (clsLicencia y el servicio SOAP ServiciosBraravan).
 // Rechaza todas las solicitudes: a las de formulario contesta "ERROR <motivo>" y a las SOAP
 // (FechaServidor incluida) un SOAP Fault. Nunca emite un código de verificación.
 // Uso: mono ServidorLicencias.exe [puerto=8095]

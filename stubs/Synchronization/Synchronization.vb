@@ -1,5 +1,5 @@
 ' Sustituto de Sync Framework (Microsoft.Synchronization y su proveedor cliente de SQL Server Compact) con lo
-' que usa la caché local de Admin (007): una sincronización de instantánea que lee en el servidor las filas de
+' que usa la caché local de Admin: una sincronización de instantánea que lee en el servidor las filas de
 ' cada tabla con el SelectIncrementalInsertsCommand de su SyncAdapter y las deja, en lugar de las anteriores,
 ' en la caché local. SQL Server Compact no se puede tener aquí: la caché es un archivo XML (DataSet.WriteXml) en
 ' la ruta de "Data Source" de la cadena de conexión del proveedor cliente.

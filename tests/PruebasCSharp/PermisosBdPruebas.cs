@@ -10,7 +10,7 @@ namespace PruebasCSharp
 
         public PermisosBdPruebas()
         {
-            // Las tablas de Administracion.construirBD (007) que leen Permisos y PermisosT.
+            // Las tablas de Administracion.construirBD de Admin que leen Permisos y PermisosT.
             new SqlServer().ExecuteQuerySet(
                 "CREATE TABLE Grupo (idGrupo VARCHAR(100) NOT NULL, Descripcion TEXT NULL, PRIMARY KEY(idGrupo));" +
                 "CREATE TABLE Sistema (idSistema VARCHAR(100) NOT NULL, Descripcion TEXT NULL, PRIMARY KEY(idSistema));" +

@@ -1,7 +1,7 @@
 Imports System.Reflection
 Imports Admin
 
-''' <summary>007: el arranque (LoginAdmin) y las vistas de Form1, por sus propios manejadores, contra el sustituto de SQL Server.</summary>
+''' <summary>Admin: el arranque (LoginAdmin) y las vistas de Form1, por sus propios manejadores, contra el sustituto de SQL Server.</summary>
 Public Class AdminPruebas
     Implements IDisposable
     Private ReadOnly avisos As New Avisos()

@@ -1,6 +1,6 @@
 Imports Admin
 
-''' <summary>007: el adaptador de la tabla Usuario y la caché local que la sincroniza, en la base de AdministradorConnectionString.</summary>
+''' <summary>Admin: el adaptador de la tabla Usuario y la caché local que la sincroniza, en la base de AdministradorConnectionString.</summary>
 Public Class CacheAdminPruebas
     Private ReadOnly sql As New BasedeDatos.SqlServer()
     Private ReadOnly conexion As String = Admin.My.MySettings.Default.AdministradorConnectionString

@@ -1,6 +1,6 @@
 Imports FacturacionCFDI
 
-''' <summary>009: el CFDI que genera el servicio de timbrado (su sustituto, que arranca tests/run.sh) con los datos de la factura.</summary>
+''' <summary>FacturacionCFDI: el CFDI que genera el servicio de timbrado (su sustituto, que arranca tests/run.sh) con los datos de la factura.</summary>
 Public Class FacturacionCFDIPruebas
     Implements IDisposable
     Private ReadOnly sas As New Sas()

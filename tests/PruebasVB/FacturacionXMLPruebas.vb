@@ -1,6 +1,6 @@
 Imports FacturacionXML
 
-''' <summary>003: el CFD de una factura (versión 2.2) y el de un recibo, por el constructor XML de 006.</summary>
+''' <summary>FacturacionXML: el CFD de una factura (versión 2.2) y el de un recibo, por el constructor XML de SelladoPAC.</summary>
 Public Class FacturacionXMLPruebas
     Implements IDisposable
     Private ReadOnly sas As New Sas()

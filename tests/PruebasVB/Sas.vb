@@ -3,7 +3,7 @@ Imports System.Diagnostics
 
 ''' <summary>
 ''' Datos de prueba de la base SAS en el sustituto de SQL Server (que arranca tests/run.sh): el esquema de
-''' 006 (sas.sql), un certificado y su llave hechos con openssl, y las filas de una factura.
+''' SelladoPAC (sas.sql), un certificado y su llave hechos con openssl, y las filas de una factura.
 ''' </summary>
 Public Class Sas
     Public ReadOnly Conexion As String
