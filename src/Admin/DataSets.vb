@@ -26,7 +26,7 @@ Partial Public Class TodosUsuarios
     End Class
 End Class
 
-' Conjuntos de datos que Form1 solo declara (Form1.2.Designer.vb); no se llenan en ninguna parte.
+' Conjuntos de datos que Form1 solo declara (Form1.CintaYGrupos.Designer.vb); no se llenan en ninguna parte.
 Partial Public Class AdministradorDataSet
     Inherits DataSet
 End Class
