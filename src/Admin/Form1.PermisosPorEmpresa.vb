@@ -5,7 +5,7 @@ Imports System.Data.DataTable
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Private Sub avacdu(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ComboBoxActualizarUsuario.KeyPress
+    Private Sub ComboBoxActualizarUsuario_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ComboBoxActualizarUsuario.KeyPress
         Try
             ' Enter moves focus to the matching action button and is marked handled so the combo
             ' does not process it. Any other key opens the list.
@@ -20,7 +20,7 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub avbg(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ComboBoxBajaGrupo.KeyPress
+    Private Sub ComboBoxBajaGrupo_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ComboBoxBajaGrupo.KeyPress
         Try
             If e.KeyChar = Chr(13) Then
                 e.Handled = True
@@ -33,7 +33,7 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub avabU(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ComboBoxBajaUsuario.KeyPress
+    Private Sub ComboBoxBajaUsuario_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ComboBoxBajaUsuario.KeyPress
         Try
             If e.KeyChar = Chr(13) Then
                 e.Handled = True
@@ -46,7 +46,7 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub avBS(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ComboBoxBajaSistema.KeyPress
+    Private Sub ComboBoxBajaSistema_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ComboBoxBajaSistema.KeyPress
         Try
             If e.KeyChar = Chr(13) Then
                 e.Handled = True

@@ -30,7 +30,7 @@ Public Class clsGenerar
     Private clsReceptor As New Receptor
 
     Public Function GeneraXML(ByRef idFactura As Int16, ByRef conexion As String, ByRef pathXSLT As String, ByRef idSerie As String, ByRef idOficina As String, ByRef id_Cliente As String, ByRef FacturaDirecta As Boolean, ByRef codigo As String, Optional ByRef ruta As String = "") As String
-        On Error GoTo L0
+        On Error GoTo ManejoError
         Dim xmlString As String
         txtFac = idFactura
         txtSerie = idSerie
@@ -69,7 +69,7 @@ Public Class clsGenerar
 
 ' Reached only through On Error. xmlString is never assigned, so any failure returns Nothing after
 ' the message box.
-L0:
+ManejoError:
         If cn IsNot Nothing Then cn.Close()
         MsgBox("error" + Err.Description, MsgBoxStyle.Critical)
         Return xmlString
@@ -101,9 +101,7 @@ L0:
             cws.fecha = CDate(dt.Rows(0).Item("fecha").ToString())
             cws.formaDePago = dt.Rows(0).Item("formaPago").ToString().Trim
             cws.condicionesDePago = "Sin Definir"
-            ' DataRow lookup by column name ignores case here, so "SUBtOTAL" reads the subTotal
-            ' column.
-            cws.subTotal = CDbl(dt.Rows(0).Item("SUBtOTAL").ToString())
+            cws.subTotal = CDbl(dt.Rows(0).Item("subTotal").ToString())
             cws.descuento = CDbl(dt.Rows(0).Item("descuento").ToString())
             cws.total = CDbl(dt.Rows(0).Item("total").ToString())
             cws.metodoDePago = dt.Rows(0).Item("metodoPago").ToString().Trim

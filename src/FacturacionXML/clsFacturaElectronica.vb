@@ -965,10 +965,10 @@ ManejoError:
     End Sub
 
     ''' <summary>
-    ''' ArchivoXML is XML text, not a file path. PATH_XSLT1 is the stylesheet path. Errors are not
+    ''' ArchivoXML is XML text, not a file path. rutaXSLT is the stylesheet path. Errors are not
     ''' caught here and reach the caller.
     ''' </summary>
-    Public Function GetCadenaOriginal(ByVal ArchivoXML As String, ByVal PATH_XSLT1 As String) As String
+    Public Function GetCadenaOriginal(ByVal ArchivoXML As String, ByVal rutaXSLT As String) As String
         Dim xslTransform As New XslCompiledTransform
         Dim XmlDoc As XmlDocument = New XmlDocument
         Dim strCadenaoriginal As StringWriter = New StringWriter
@@ -979,7 +979,7 @@ ManejoError:
         XmlDoc.LoadXml(ArchivoXML)
         Dim myXPathNavigator As XPathNavigator = XmlDoc.CreateNavigator()
 
-        xslTransform.Load(PATH_XSLT1)
+        xslTransform.Load(rutaXSLT)
         ' The transform result is written to the StringWriter and returned as the original string.
         xslTransform.Transform(DirectCast(myXPathNavigator, IXPathNavigable), DirectCast(Nothing, XsltArgumentList), DirectCast(strCadenaoriginal, TextWriter))
 

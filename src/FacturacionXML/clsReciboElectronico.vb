@@ -20,7 +20,7 @@ Option Explicit On
     ''' </summary>
     Public Function GeneraXML(ByRef idFactura As Short, ByRef conexion As String, ByRef pathXSLT As String, Optional ByRef ruta As String = "") As String
         Dim res As String
-        On Error GoTo L0
+        On Error GoTo ManejoError
         xml = New GenerarXML.clsGenerarXML
 
         txtFac = idFactura
@@ -45,7 +45,7 @@ Option Explicit On
 
         Return xml.getXML
 
-L0:
+ManejoError:
         MsgBox("error" & Err.Description, MsgBoxStyle.Critical)
         Exit Function
     End Function

@@ -9,7 +9,7 @@ Module conexion
     ''' On failure it shows the error and returns Nothing.
     ''' </summary>
     Public Function Abrir_Conexion() As ADODB.Connection
-        On Error GoTo L0
+        On Error GoTo SIGUIENTE
         Dim Conn As ADODB.Connection
 
         Conn = New ADODB.Connection
@@ -25,7 +25,7 @@ Module conexion
         Abrir_Conexion = Conn
         Conn = Nothing
         Exit Function
-L0:
+SIGUIENTE:
         MsgBox(Err.Description)
         Exit Function
     End Function

@@ -16,13 +16,13 @@ Public Class clsArrayNodos
   ''' </summary>
   Private aArrNodos() As TArrNodo
 
-  Private Sub Class_Initialize_Renamed()
+  Private Sub Class_Initialize()
     ReDim aArrNodos(0)
   End Sub
 
   Public Sub New()
     MyBase.New()
-    Class_Initialize_Renamed()
+    Class_Initialize()
   End Sub
 
   Public Sub Clear()

@@ -226,21 +226,13 @@ Public Class clsFacturaElectronica
 
                 CFDITA.url(Replace(Replace(response, "SUCCESS: ", ""), "CFDI CREADO EXITOSAMENTE: ", ""), id)
 
-                Dim str As String()
-                Dim ruta2 As String
+                Dim datos As String()
 
-
-                ruta2 = Application.ExecutablePath()
-                ruta2 = ruta2.Replace("SelladoPAC.dll", "")
-
-
-                If ruta <> "" Then File.Copy(Application.StartupPath + "\Fact1.xml", ruta, True)
-
-                str = LeerXmlCFDI(sello, pathXSLT)
-                CFDITA.GUARDARTIMBRADO(response, str(7).Trim, str(3).Trim, str(1).Trim, str(2).Trim, str(0).Trim, id)
-                ' If the stamped XML has no FechaTimbrado attribute, str(8) is Nothing and Trim
+                datos = LeerXmlCFDI(sello, pathXSLT)
+                CFDITA.GUARDARTIMBRADO(response, datos(7).Trim, datos(3).Trim, datos(1).Trim, datos(2).Trim, datos(0).Trim, id)
+                ' If the stamped XML has no FechaTimbrado attribute, datos(8) is Nothing and Trim
                 ' throws before the row is inserted.
-                FACTURAS_CFDITA.Insert(str(7).Trim, CDate(str(8).Trim), str(6).Trim, response, str(10).Trim)
+                FACTURAS_CFDITA.Insert(datos(7).Trim, CDate(datos(8).Trim), datos(6).Trim, response, datos(10).Trim)
 
 
                 Return sello
@@ -268,17 +260,16 @@ Public Class clsFacturaElectronica
     ''' noCertificadoSAT, 7 UUID, 8 FechaTimbrado, 9 noCertificado, 10 selloSAT again.
     ''' </summary>
     Public Function LeerXmlCFDI(ByVal strxml As String, ByVal dir As String) As String()
-        Dim str As String
-        Dim str2 As String
+        Dim certificado As String
         Dim DataTimbrado As String
         Dim reader As XmlTextReader = New XmlTextReader(System.Windows.Forms.Application.StartupPath + "\Fact1.xml")
         ' A DTD in the file is skipped instead of making Read throw.
         reader.DtdProcessing = DtdProcessing.Ignore
-        Dim str3 As String = ""
-        str2 = ""
+        Dim sello As String = ""
+        certificado = ""
         ' folio defaults to "0", and DataTimbrado stays Nothing if the stamp has no FechaTimbrado.
-        Dim str4 As String = "0"
-        Dim str5 As String = ""
+        Dim folio As String = "0"
+        Dim selloSAT As String = ""
         Dim NoCertificado As String = ""
         Dim NoCertificadoSAT As String = ""
         Dim Uuid As String = ""
@@ -288,16 +279,16 @@ Public Class clsFacturaElectronica
             If reader.HasAttributes Then
                 Do While reader.MoveToNextAttribute
                     If (reader.Name = "sello") Then
-                        str3 = reader.Value
+                        sello = reader.Value
                     End If
                     If (reader.Name = "certificado") Then
-                        str2 = reader.Value
+                        certificado = reader.Value
                     End If
                     If (reader.Name = "folio") Then
-                        str4 = reader.Value
+                        folio = reader.Value
                     End If
                     If (reader.Name = "selloSAT") Then
-                        str5 = reader.Value
+                        selloSAT = reader.Value
                     End If
                     If (reader.Name = "noCertificadoSAT") Then
                         NoCertificadoSAT = reader.Value
@@ -316,20 +307,19 @@ Public Class clsFacturaElectronica
         Loop
         reader.Close()
         ' The upper bound of 10 gives 11 slots, indexed 0 to 10.
-        Dim dxDXArray2 As String() = New String(10) {}
-        dxDXArray2(0) = str3
-        dxDXArray2(1) = str2
-        str = GetCadenaOriginal(strxml, dir)
-        dxDXArray2(2) = str
-        dxDXArray2(3) = strxml
-        dxDXArray2(4) = str4
-        dxDXArray2(5) = str5
-        dxDXArray2(6) = NoCertificadoSAT
-        dxDXArray2(7) = Uuid
-        dxDXArray2(8) = DataTimbrado
-        dxDXArray2(9) = NoCertificado
-        dxDXArray2(10) = str5
-        Return dxDXArray2
+        Dim datos As String() = New String(10) {}
+        datos(0) = sello
+        datos(1) = certificado
+        datos(2) = GetCadenaOriginal(strxml, dir)
+        datos(3) = strxml
+        datos(4) = folio
+        datos(5) = selloSAT
+        datos(6) = NoCertificadoSAT
+        datos(7) = Uuid
+        datos(8) = DataTimbrado
+        datos(9) = NoCertificado
+        datos(10) = selloSAT
+        Return datos
     End Function
 
     ''' <summary>
@@ -368,12 +358,12 @@ Public Class clsFacturaElectronica
 
         If Sello <> "" Then
 
-            Dim str As String() = LeerXmlCFDI(Sello, RutaXSLT)
+            Dim datos As String() = LeerXmlCFDI(Sello, RutaXSLT)
 
             File.Copy(Application.StartupPath + "\Fact1.xml", RutaXML, True)
 
-            CFDITA.GUARDARTIMBRADO(response, str(7).Trim, str(3).Trim, str(1).Trim, str(2).Trim, str(0).Trim, id)
-            FACTURAS_CFDITA.Insert(str(7).Trim, CDate(str(8).Trim), str(6).Trim, response, str(10).Trim)
+            CFDITA.GUARDARTIMBRADO(response, datos(7).Trim, datos(3).Trim, datos(1).Trim, datos(2).Trim, datos(0).Trim, id)
+            FACTURAS_CFDITA.Insert(datos(7).Trim, CDate(datos(8).Trim), datos(6).Trim, response, datos(10).Trim)
 
         Else
             Return Nothing
@@ -1005,18 +995,16 @@ Public Class clsFacturaElectronica
 
 
     ''' <summary>
-    ''' Applies the stylesheet at PATH_XSLT1 to the XML text and returns the output as a string. The
+    ''' Applies the stylesheet at rutaXSLT to the XML text and returns the output as a string. The
     ''' stylesheet file is reloaded on every call.
     ''' </summary>
-    Public Function GetCadenaOriginal(ByVal ArchivoXML As String, ByVal PATH_XSLT1 As String) As String
+    Public Function GetCadenaOriginal(ByVal ArchivoXML As String, ByVal rutaXSLT As String) As String
 
         Dim xslt As New XslCompiledTransform
 
         Dim newDoc As New Xml.XmlDocument
 
-        Dim writer2 As IO.StringWriter = New StringWriter
-
-        Dim str As String
+        Dim writer As IO.StringWriter = New StringWriter
 
         Dim navigator As XPath.XPathNavigator
 
@@ -1026,9 +1014,8 @@ Public Class clsFacturaElectronica
         newDoc.XmlResolver = Nothing
         newDoc.LoadXml(ArchivoXML)
         navigator = newDoc.CreateNavigator()
-        xslt.Load(PATH_XSLT1)
-        xslt.Transform(navigator, Nothing, writer2)
-        str = writer2.ToString
-        Return str
+        xslt.Load(rutaXSLT)
+        xslt.Transform(navigator, Nothing, writer)
+        Return writer.ToString
     End Function
 End Class

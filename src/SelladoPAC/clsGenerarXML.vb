@@ -13,14 +13,14 @@ Public Class clsGenerarXML
     Private ComprobanteXML As IXMLDOMNode
     Private msgError As String
 
-    Private Sub Class_Initialize_Renamed()
+    Private Sub Class_Initialize()
         m_xmlDOM = CrearDOM
     End Sub
 
 
     Public Sub New()
         MyBase.New()
-        Class_Initialize_Renamed()
+        Class_Initialize()
     End Sub
 
 
@@ -518,7 +518,7 @@ ErrorSave:
 
     'Busca un nodo y regresa el valor de un atributo.
     Private Function getValorXML(ByRef XML_Node As IXMLDOMNode, ByRef nodoName As String, ByRef Attrib As String) As String
-        On Error GoTo Error_Renamed
+        On Error GoTo ErrorValorXML
         Dim r As Integer
         Dim childNodes As IXMLDOMNodeList
         Dim i As Integer
@@ -547,7 +547,7 @@ ErrorSave:
             End If
         Next
         Exit Function
-Error_Renamed:
+ErrorValorXML:
         MsgBox(Err.Description)
     End Function
 End Class

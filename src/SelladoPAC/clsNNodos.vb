@@ -12,13 +12,13 @@ Public Class clsNNodos
 
     Private aNodos() As TNodo
 
-    Private Sub Class_Initialize_Renamed()
+    Private Sub Class_Initialize()
         ReDim aNodos(0)
     End Sub
 
     Sub New()
         MyBase.New()
-        Class_Initialize_Renamed()
+        Class_Initialize()
     End Sub
 
     Sub Clear()

@@ -17,7 +17,7 @@ Public Class clsReciboElectronico
     ''' error.
     ''' </summary>
     Public Function GeneraXML(ByRef idFactura As Short, ByRef conexion As String, ByRef pathXSLT As String, Optional ByRef ruta As String = "") As String
-        On Error GoTo l0
+        On Error GoTo ManejoError
 
         xml = New clsGenerarXML
         ' Every query below splices this id in as text through Trim.
@@ -48,7 +48,7 @@ Public Class clsReciboElectronico
         Return xml.getXML
 ' Only reached through On Error, since the Return above leaves first; the function then returns
 ' Nothing.
-l0:
+ManejoError:
         MsgBox("error" & Err.Description, MsgBoxStyle.Critical)
     End Function
 
