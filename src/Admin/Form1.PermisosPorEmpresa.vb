@@ -9,7 +9,7 @@ Partial Public Class Form1
         Try
             ' Enter moves focus to the matching action button and is marked handled so the combo
             ' does not process it. Any other key opens the list.
-            If e.KeyChar = Chr(13) Then
+            If e.KeyChar = ControlChars.Cr Then
                 e.Handled = True
                 TextBoxActualizarPassword.Focus()
             Else
@@ -22,7 +22,7 @@ Partial Public Class Form1
 
     Private Sub ComboBoxBajaGrupo_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ComboBoxBajaGrupo.KeyPress
         Try
-            If e.KeyChar = Chr(13) Then
+            If e.KeyChar = ControlChars.Cr Then
                 e.Handled = True
                 Button4.Focus()
             Else
@@ -35,7 +35,7 @@ Partial Public Class Form1
 
     Private Sub ComboBoxBajaUsuario_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ComboBoxBajaUsuario.KeyPress
         Try
-            If e.KeyChar = Chr(13) Then
+            If e.KeyChar = ControlChars.Cr Then
                 e.Handled = True
                 ButtonAceptarBajaUsuario.Focus()
             Else
@@ -48,7 +48,7 @@ Partial Public Class Form1
 
     Private Sub ComboBoxBajaSistema_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ComboBoxBajaSistema.KeyPress
         Try
-            If e.KeyChar = Chr(13) Then
+            If e.KeyChar = ControlChars.Cr Then
                 e.Handled = True
                 Button12.Focus()
             Else

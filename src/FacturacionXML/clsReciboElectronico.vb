@@ -74,7 +74,7 @@ ManejoError:
              " where idRecibo = " & Trim(txtFac)
 
         Rst = New ADODB.Recordset
-        Rst.Open(SQL, Conn, 2, 3)
+        Rst.Open(SQL, Conn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
         ' If the receipt is not found, nodos stays Nothing and that is what CrearNodoComprobante
         ' receives.
@@ -117,7 +117,7 @@ ManejoError:
               "WHERE idMatriz=1"
 
         Rst = New ADODB.Recordset
-        Rst.Open(SQL, Conn, 2, 3)
+        Rst.Open(SQL, Conn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If Not Rst.EOF Then
             nodos = New GenerarXML.clsNNodos
@@ -138,7 +138,7 @@ ManejoError:
               "WHERE idMatriz=1"
 
         Rst = New ADODB.Recordset
-        Rst.Open(SQL, Conn, 2, 3)
+        Rst.Open(SQL, Conn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If Not Rst.EOF Then
             nodos = New GenerarXML.clsNNodos
@@ -177,7 +177,7 @@ ManejoError:
         ' ExpedidoEn is taken from head office when the receipt's cash register has idSucursal 0,
         ' otherwise from that branch of matrix 1.
         Rst = New ADODB.Recordset
-        Rst.Open(SQL, Conn, 2, 3)
+        Rst.Open(SQL, Conn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If Not Rst.EOF Then
             nodos = New GenerarXML.clsNNodos
             For i = 0 To Rst.Fields.Count - 1
@@ -214,7 +214,7 @@ ManejoError:
 
         SQL = "Select idClienteRec from TBL_RECIBO F where F.idRecibo = " & Trim(txtFac)
         Rst = New ADODB.Recordset
-        Rst.Open(SQL, Conn, 2, 3)
+        Rst.Open(SQL, Conn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If Not Rst.EOF Then
             idCliente = Rst.Fields(0).Value
 
@@ -229,7 +229,7 @@ ManejoError:
             End If
 
             Rst = New ADODB.Recordset
-            Rst.Open(SQL, Conn, 2, 3)
+            Rst.Open(SQL, Conn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If Not Rst.EOF Then
                 nodos = New GenerarXML.clsNNodos
                 For i = 0 To Rst.Fields.Count - 1
@@ -248,7 +248,7 @@ ManejoError:
                           "from dbo.TBL_FACT_CLIENTE where idCliente = " & Trim(idCliente)
 
                 Rst = New ADODB.Recordset
-                Rst.Open(SQL, Conn, 2, 3)
+                Rst.Open(SQL, Conn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Not Rst.EOF Then
                     nodos = New GenerarXML.clsNNodos
                     For i = 0 To Rst.Fields.Count - 1
@@ -284,7 +284,7 @@ ManejoError:
                 "from dbo.TBL_RECIBO_DETALLEREC DF inner join dbo.TBL_SERVICIO A  ON DF.idSer  = A.idServicio where idRec = " & Trim(txtFac)
 
         Rst = New ADODB.Recordset
-        Rst.Open(SQL, Conn, 2, 3)
+        Rst.Open(SQL, Conn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If Not Rst.EOF Then
 
             While Not Rst.EOF
@@ -334,7 +334,7 @@ ManejoError:
                                                    "from dbo.TBL_RECIBO_DETALLEREC d inner join TBL_SERVICIO a on d.idSer = a.idServicio where (case when isnumeric(retencion2)=1 then convert(float,retencion2) else convert(float,0) end) > 0 and  idRec=" & Trim(txtFac) & ") I group by  impuesto  "
 
         Rst = New ADODB.Recordset
-        Rst.Open(SQL, Conn, 2, 3)
+        Rst.Open(SQL, Conn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If Not Rst.EOF Then
 
             While Not Rst.EOF
@@ -375,7 +375,7 @@ ManejoError:
                       "group by  impuesto, tasa  "
 
         Rst = New ADODB.Recordset
-        Rst.Open(SQL, Conn, 2, 3)
+        Rst.Open(SQL, Conn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If Not Rst.EOF Then
 
             While Not Rst.EOF
@@ -416,7 +416,7 @@ ManejoError:
                 " where idRecibo = " & Trim(txtFac)
 
         Rst = New ADODB.Recordset
-        Rst.Open(SQL, Conn, 2, 3)
+        Rst.Open(SQL, Conn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If Not Rst.EOF Then
 
             xml.SellarCFD(Trim(Rst.Fields(0).Value), Trim(Rst.Fields(1).Value), PATH_XSLT, Trim(Rst.Fields(2).Value), Trim(Rst.Fields(3).Value), Trim(Rst.Fields(4).Value))

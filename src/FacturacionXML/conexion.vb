@@ -16,8 +16,7 @@ Module conexion
 
         With Conn
             .ConnectionTimeout = 120
-            ' adUseClient: recordsets use client-side cursors.
-            .CursorLocation = 3
+            .CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
             .Open(strConexion)
         End With

@@ -43,7 +43,7 @@ Public Class clsReciboElectronico
         ' Any reply other than "OK" is treated as the error text and shown to the user.
         resp = xml.GuardarXML(ruta)
         If resp <> "OK" Then
-            MsgBox("Error durante la generacion del Documento" + Chr(13) + resp, MsgBoxStyle.Critical, "Recibo Electronico")
+            MsgBox("Error durante la generacion del Documento" + vbCr + resp, MsgBoxStyle.Critical, "Recibo Electronico")
         End If
         Return xml.getXML
 ' Only reached through On Error, since the Return above leaves first; the function then returns
