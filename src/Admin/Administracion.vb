@@ -369,7 +369,6 @@ Public Class Administracion
 
         Dim SetQuery As String
         Dim UpdateQuery As String
-        Dim ua As Integer
 
         SetQuery = "Insert into Usuario_tiene_Componente (Usuario_idUsuario,Componente_NombreComponente,Componente_Sistema_idSistema,Estado_idEstado) values('" + Texto(Usuario) + "','" + Texto(idComponente) + "','" + Texto(idSistema) + "'," + idEstado.ToString + ")"
 
@@ -396,7 +395,6 @@ Public Class Administracion
 
         Dim SetQuery As String
         Dim UpdateQuery As String
-        Dim ua As Integer
 
         SetQuery = "Insert into Usuario_tiene_Empresa (Usuario_idUsuario,Empresa_NombreEmpresa,Empresa_Sistema_idSistema,Estado_idEstado) values('" + Texto(Usuario) + "','" + Texto(idEmpresa) + "','" + Texto(idSistema) + "'," + idEstado.ToString + ")"
 

@@ -11,8 +11,6 @@ namespace BasedeDatos
         private SqlDataAdapter adapter;
         private DataSet result;
         private SqlCommand command;
-        private SqlDataReader resultReader;
-        private String resultString;
 
         //Consulta ok
         public DataSet ExecuteQueryGet(String query, String strConnexion)
@@ -29,7 +27,7 @@ namespace BasedeDatos
             }
             catch
             {
-                return result = new DataSet();
+                return new DataSet();
             }
             finally
             {
@@ -46,16 +44,12 @@ namespace BasedeDatos
                 conn.Open();
                 command = new SqlCommand(query, conn);
                 // Al cerrar el lector se cierra también su conexión
-                resultReader = command.ExecuteReader(CommandBehavior.CloseConnection);
-                return resultReader;
+                return command.ExecuteReader(CommandBehavior.CloseConnection);
             }
             catch
             {
                 if (conn != null) conn.Close();
-                return resultReader = null;
-            }
-            finally
-            {
+                return null;
             }
         }
 
@@ -67,12 +61,11 @@ namespace BasedeDatos
                 conn = new SqlConnection(strConnexion);
                 conn.Open();
                 command = new SqlCommand(query, conn);
-                resultString = command.ExecuteScalar().ToString();
-                return resultString;
+                return command.ExecuteScalar().ToString();
             }
             catch
             {
-                return resultString = null;
+                return null;
             }
             finally
             {
@@ -95,7 +88,7 @@ namespace BasedeDatos
             }
             catch
             {
-                return result = new DataSet();
+                return new DataSet();
             }
             finally
             {

@@ -64,8 +64,7 @@ Public Class clsGenerar
         ' The other service calls use whatever Url the proxy holds when they run: the configured
         ' endpoint, the same one set here.
         selloService.Url = My.Settings.FacturacionElectronicaNueva_FacturacionElectronica_SelloDigitalCFDIService
-        Dim xmlGenerado = selloService.generarCFDI(cws, codigo)
-        Return xmlGenerado
+        Return selloService.generarCFDI(cws, codigo)
 
 ' Reached only through On Error. xmlString is never assigned, so any failure returns Nothing after
 ' the message box.
@@ -149,8 +148,7 @@ ManejoError:
             domicilioFiscal.referencia = ""
             ' The place of issue is the issuer's localidad column, which holds the state value.
             cws.lugarExpedicion = dt.Rows(0).Item("localidad").ToString().Trim()
-            Dim i As Integer = 0
-            Dim regimen(0 To i) As RegimenFiscal
+            Dim regimen(0 To 0) As RegimenFiscal
             Dim rf As New RegimenFiscal
             rf.regimen = dt.Rows(0).Item("regimen").ToString().Trim()
             regimen(0) = rf
@@ -237,8 +235,7 @@ ManejoError:
         cn.Close()
         If ds.Tables.Item("Conceptos").Rows.Count > 0 Then
             dt = ds.Tables.Item("Conceptos")
-            Dim i As Integer = 0
-            Dim conceptosArr(0 To i) As Concepto
+            Dim conceptosArr(0 To 0) As Concepto
             Dim conc As New Concepto
             conc.noIdentificacion = dt.Rows(0).Item("Nom").ToString().Trim()
             conc.unidad = dt.Rows(0).Item("unidad").ToString().Trim()
@@ -277,9 +274,8 @@ ManejoError:
             ' Nothing is retained, and the single VAT transfer is the transferred total.
             imp.totalImpuestosRetenidos = 0
             imp.totalImpuestosTrasladados = CDbl(dt.Rows(0).Item("importe").ToString())
-            Dim i As Integer = 0
             ' (0 To 0) creates exactly one element, the single VAT transfer.
-            Dim trasladoArr(0 To i) As Traslado
+            Dim trasladoArr(0 To 0) As Traslado
             tras.importe = CDbl(dt.Rows(0).Item("importe").ToString())
             tras.impuesto = dt.Rows(0).Item("impuesto").ToString()
             tras.tasa = CDbl(dt.Rows(0).Item("tasa").ToString())
@@ -301,48 +297,42 @@ ManejoError:
     ''' Malformed XML or a missing stylesheet throws to the caller, since there is no error handler.
     ''' </summary>
     Public Function GetCadenaOriginal(ByVal ArchivoXML As String, ByVal RutaXSLT_ As String) As String
-        Dim x As New XslCompiledTransform
+        Dim xslt As New XslCompiledTransform
         Dim Xml As New XmlDocument
-        Dim XPN As XPathNavigator
-        Dim r As String
-        Dim SW As New StringWriter
+        Dim navigator As XPathNavigator
+        Dim writer As New StringWriter
 
         ' Keeps LoadXml from fetching external DTDs or entities referenced by the document.
         Xml.XmlResolver = Nothing
         Xml.LoadXml(ArchivoXML)
-        XPN = Xml.CreateNavigator
+        navigator = Xml.CreateNavigator
 
         ' The stylesheet is loaded and compiled again on every call.
-        x.Load(RutaXSLT_)
-        x.Transform(XPN, Nothing, SW)
+        xslt.Load(RutaXSLT_)
+        xslt.Transform(navigator, Nothing, writer)
 
-        r = SW.ToString()
-        Return r
+        Return writer.ToString()
     End Function
 
     ''' <summary>
     ''' Thin pass-through. The meaning of the returned code is defined by the stamping service.
     ''' </summary>
     Public Function CancelarFactura(ByVal serie As String, ByVal folio As String, ByVal codigo As String) As Integer
-        Dim respuesta As Integer = selloService.cancelarFacturaCFDI(serie, folio, codigo)
-        Return respuesta
+        Return selloService.cancelarFacturaCFDI(serie, folio, codigo)
     End Function
 
     ''' <summary>
     ''' Returns the service's count of folios left for the series.
     ''' </summary>
     Public Function ObtenerFoliosRestantes(ByVal serie As String, ByVal codigo As String) As Integer
-        Dim response As Integer = selloService.getFoliosRestantesCFDI(serie, codigo)
-        Return response
+        Return selloService.getFoliosRestantesCFDI(serie, codigo)
     End Function
 
     Public Function GetXML(ByVal serie As String, ByVal folio As String, ByVal Codigo As String) As String
-        Dim response As String = selloService.getXMLCFDI(serie, folio, Codigo)
-        Return response
+        Return selloService.getXMLCFDI(serie, folio, Codigo)
     End Function
 
     Public Function VerificaCFDI(ByVal idSAT As String, ByVal codigo As String) As Integer
-        Dim resultado As Integer = selloService.verificaCFDI(idSAT, codigo)
-        Return resultado
+        Return selloService.verificaCFDI(idSAT, codigo)
     End Function
 End Class

@@ -441,7 +441,6 @@ ManejoError:
                 Dim i As Short
                 Dim dato As String
                 Dim campo As String
-                Dim valor As String
 
                 Cliente = New GenerarXML.clsNNodos
 
@@ -491,9 +490,6 @@ ManejoError:
 
                 If rs.EOF = False Then
                     Dim i As Short
-                    Dim dato As String
-                    Dim campo As String
-                    Dim valor As String
 
                     Cliente = New GenerarXML.clsNNodos
 
@@ -568,7 +564,6 @@ ManejoError:
                 Dim i As Short
                 Dim dato As String
                 Dim campo As String
-                Dim valor As String
 
                 Cliente = New GenerarXML.clsNNodos
 
@@ -612,9 +607,6 @@ ManejoError:
                 If rs.EOF = False Then
 
                     Dim i As Short
-                    Dim dato As String
-                    Dim campo As String
-                    Dim valor As String
 
                     Cliente = New GenerarXML.clsNNodos
 
@@ -676,7 +668,6 @@ ManejoError:
                 Dim i As Short
                 Dim dato As String
                 Dim campo As String
-                Dim valor As String
 
                 nodos = New GenerarXML.clsNNodos
 
@@ -738,7 +729,6 @@ ManejoError:
                 Dim i As Short
                 Dim dato As String
                 Dim campo As String
-                Dim valor As String
 
                 nodos = New GenerarXML.clsNNodos
 
@@ -806,9 +796,6 @@ ManejoError:
             While atributos.EOF = False
 
                 Dim i As Short
-                Dim dato As String
-                Dim campo As String
-                Dim valor As String
 
                 ''Nodo de taslados
                 nodos = New GenerarXML.clsNNodos
@@ -888,9 +875,6 @@ ManejoError:
         If atributos.EOF = False Then
             While atributos.EOF = False
                 Dim i As Short
-                Dim dato As String
-                Dim campo As String
-                Dim valor As String
 
                 ''Nodo de taslados
                 nodos = New GenerarXML.clsNNodos

@@ -41,21 +41,15 @@ Public Class clsArrayNodos
   ''' entries.
   ''' </summary>
   Public Function UBoundNodos() As Short
-    Dim intResult As Short
-    intResult = UBound(aArrNodos)
-    UBoundNodos = intResult
+    UBoundNodos = UBound(aArrNodos)
   End Function
 
   Public Function getnombrNodo(ByRef i As Short) As String
-    Dim strResult As String
-    strResult = aArrNodos(i).nombrNodo
-    getnombrNodo = strResult
+    getnombrNodo = aArrNodos(i).nombrNodo
   End Function
 
   Public Function getNodos(ByRef i As Short) As Object
-    Dim strResult As Object
-    strResult = aArrNodos(i).aNodos
-    getNodos = strResult
+    getNodos = aArrNodos(i).aNodos
   End Function
 
 End Class

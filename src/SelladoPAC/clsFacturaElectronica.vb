@@ -37,19 +37,7 @@ Public Class clsFacturaElectronica
     ''' Reads the whole file, so a missing path throws. An empty file returns "".
     ''' </summary>
     Public Function ConvertirBase64(ByVal Direccion As String) As String
-        Dim strBase64 As String = ""
-
-        Dim binaryData() As Byte
-
-        binaryData = System.IO.File.ReadAllBytes(Direccion)
-
-        Dim base64 As String = Convert.ToBase64String(binaryData)
-
-
-        strBase64 = base64
-
-
-        Return strBase64
+        Return Convert.ToBase64String(System.IO.File.ReadAllBytes(Direccion))
 
 
     End Function
@@ -91,9 +79,7 @@ Public Class clsFacturaElectronica
         login.soapusername = UsuarioPAC
         login.soappassword = ContraseñaPAC
         service.Login = login
-        Dim s = New Object
-
-        s = service.cancel_invoice(UUID, 0, modGeneral.pwd, modGeneral.Cer, modGeneral.key, modGeneral.RFC)
+        Dim s = service.cancel_invoice(UUID, 0, modGeneral.pwd, modGeneral.Cer, modGeneral.key, modGeneral.RFC)
 
         ' The cancel service answers with the UUID followed by ": SUCCESS". Stripping that suffix
         ' and any commas must leave exactly the UUID. For example, "<uuid>: SUCCESS" becomes
@@ -103,7 +89,7 @@ Public Class clsFacturaElectronica
         ' The local record is marked as canceled only when a UUID was found and the service echoes
         ' it. Otherwise the function returns False, the default for Boolean.
         If UUID <> "" And sellorecuperado = UUID Then
-            Dim addrowcanceled As Integer = CancelarCFDITA.Cancelar(noFactura, UUID)
+            CancelarCFDITA.Cancelar(noFactura, UUID)
             CancelarSellado = True
         End If
 
@@ -178,17 +164,13 @@ Public Class clsFacturaElectronica
         UsuarioPAC = db.DATOS_SISTEMA_SAT.Rows(0)(0).ToString
         ContraseñaPAC = db.DATOS_SISTEMA_SAT.Rows(0)(1).ToString
 
-        Dim xml2 As String = xml.getXML()
-
         Dim service As New invoice_webserviceService
         service.Url = My.Settings.URLPAC
         Dim login As New LoginObject
         login.soapusername = UsuarioPAC
         login.soappassword = ContraseñaPAC
         service.Login = login
-        Dim response = New Object
-
-        response = service.generate_invoice(xml2, 1, 1, ConvertirBase64(Cer), ConvertirBase64(key), pwd)
+        Dim response = service.generate_invoice(xml.getXML(), 1, 1, ConvertirBase64(Cer), ConvertirBase64(key), pwd)
 
         ' A successful response looks like "SUCCESS: CFDI CREADO EXITOSAMENTE: " followed by the
         ' address of the stamped XML. Removing both prefixes and every space leaves only that
@@ -328,12 +310,9 @@ Public Class clsFacturaElectronica
     ''' </summary>
     Private Function Sellado(ByVal response) As String
         Dim xmls As String
-        xmls = CType(response, String)
-        xmls = Replace(Replace(xmls, "SUCCESS: ", ""), "CFDI CREADO EXITOSAMENTE: ", "")
+        xmls = Replace(Replace(response, "SUCCESS: ", ""), "CFDI CREADO EXITOSAMENTE: ", "")
         Dim xml As XDocument = XDocument.Load(xmls)
-        Dim lnkNombre As String = xml.ToString()
-        Dim lnkPath As String = lnkNombre
-        Sellado = lnkPath
+        Sellado = xml.ToString()
     End Function
     ''' <summary>
     ''' Rebuilds the saved files and fiscal rows from an address that was already stamped, without
@@ -413,7 +392,6 @@ Public Class clsFacturaElectronica
 
     Private Sub ComprobanteDirecto()
         Dim bd As Connection = Abrir_Conexion()
-        Dim xml1 As clsGenerarXML = Me.xml
         ' noCertificado, certificado and sello are selected as '' and are dropped by the blank
         ' filter.
         Dim sSQL As String = "SELECT F.SERIE AS serie, FD.FACTURA AS folio, CONVERT(varchar(19), FD.FECHA, 126) AS fecha, F.NAPROBACION AS noAprobacion, F.AAPROBACION AS anoAprobacion, 'EN UNA SOLA EXHIBICION' AS formaDePago, CONVERT(decimal(12, 2), FD.IMPORTE) AS subTotal, 0.00 AS descuento, CONVERT(decimal(12, 2), FD.IMPORTE) + CONVERT(decimal(12, 2), FD.IVA) AS total, " & _
@@ -430,9 +408,9 @@ Public Class clsFacturaElectronica
             Dim sDato As String
             i = 0
             Do While (i <= (rs.Fields.Count - 1))
-                sval = CType(rs.Fields.Item(i).Value, String)
+                sval = rs.Fields.Item(i).Value
                 sNombre = rs.Fields.Item(i).Name
-                sDato = CType(rs.Fields.Item(i).Value, String)
+                sDato = rs.Fields.Item(i).Value
                 If (Len(Trim(sval)) > 0) Then
                     Nodos.Add(sNombre, sDato)
                 End If
@@ -441,13 +419,12 @@ Public Class clsFacturaElectronica
         Else
             System.Windows.Forms.MessageBox.Show("Verifique los datos del comprobante.", "Factura Eléctronica: Comprobante")
         End If
-        xml1.CrearNodoComprobante(Nodos)
+        xml.CrearNodoComprobante(Nodos)
     End Sub
 
 
     Private Sub Emisor()
         Dim bd As Connection = Abrir_Conexion()
-        Dim xml As clsGenerarXML = Me.xml
         Dim arrEmisor As clsArrayNodos = New clsArrayNodos
 
         ' GROUP BY collapses repeated rows, and only the first RFC and name pair is read.
@@ -459,18 +436,17 @@ Public Class clsFacturaElectronica
             Nodos = New clsNNodos
             Dim i As Short
             Dim sval As String
-            Dim sNombre As String
             Dim sDato As String
             i = 0
             Do While (i <= (rs.Fields.Count - 1))
-                If (Len(Trim(CType(rs.Fields.Item(i).Value, String))) > 0) Then
-                    sval = CType(rs.Fields.Item(i).Name, String)
-                    sDato = CType(rs.Fields.Item(i).Value, String)
+                If (Len(Trim(rs.Fields.Item(i).Value)) > 0) Then
+                    sval = rs.Fields.Item(i).Name
+                    sDato = rs.Fields.Item(i).Value
                     Nodos.Add(sval, sDato)
                 End If
                 ' RFC is captured even when it is blank, which empties the later PAC lookup.
                 If (rs.Fields.Item(i).Name = "rfc") Then
-                    RFC = CType(rs.Fields.Item(i).Value, String)
+                    RFC = rs.Fields.Item(i).Value
                 End If
                 i = (i + 1)
             Loop
@@ -488,14 +464,13 @@ Public Class clsFacturaElectronica
             Dim Nodos As clsNNodos
             Nodos = New clsNNodos
             Dim i As Short
-            Dim sval As String
             Dim sNombre As String
             Dim sDato As String
             i = 0
             Do While (i <= (rs.Fields.Count - 1))
-                If (Len(Trim(CType(rs.Fields.Item(i).Value, String))) > 0) Then
-                    sNombre = CType(rs.Fields.Item(i).Name, String)
-                    sDato = CType(rs.Fields.Item(i).Value, String)
+                If (Len(Trim(rs.Fields.Item(i).Value)) > 0) Then
+                    sNombre = rs.Fields.Item(i).Name
+                    sDato = rs.Fields.Item(i).Value
                     Nodos.Add(sNombre, sDato)
                 End If
                 i = (i + 1)
@@ -515,14 +490,13 @@ Public Class clsFacturaElectronica
             Dim Nodos As clsNNodos
             Nodos = New clsNNodos
             Dim i As Short
-            Dim sval As String
             Dim sNombre As String
             Dim sDato As String
             i = 0
             Do While (i <= (rs.Fields.Count - 1))
-                If (Len(Trim(CType(rs.Fields.Item(i).Value, String))) > 0) Then
-                    sNombre = CType(rs.Fields.Item(i).Name, String)
-                    sDato = CType(rs.Fields.Item(i).Value, String)
+                If (Len(Trim(rs.Fields.Item(i).Value)) > 0) Then
+                    sNombre = rs.Fields.Item(i).Name
+                    sDato = rs.Fields.Item(i).Value
                     Nodos.Add(sNombre, sDato)
                 End If
 
@@ -540,13 +514,12 @@ Public Class clsFacturaElectronica
             Dim Nodos As clsNNodos
             Nodos = New clsNNodos
             Dim i As Short
-            Dim sval As String
             Dim sNombre As String
             Dim sDato As String
             ' Only the first column, Regimen, is read.
             For i = 0 To 0
                 If (Len(Trim((rs.Fields.Item(i).Value.ToString).ToCharArray)) > 0) Then
-                    sNombre = CType(rs.Fields.Item(i).Name, String)
+                    sNombre = rs.Fields.Item(i).Name
                     sDato = (rs.Fields.Item(i).Value.ToString).Trim
                     Nodos.Add(sNombre, sDato)
                 End If
@@ -560,7 +533,6 @@ Public Class clsFacturaElectronica
 
     Private Sub ReceptorNormal()
         Dim bd As Connection = Abrir_Conexion()
-        Dim xml As clsGenerarXML = Me.xml
         Dim arrReceptor As clsArrayNodos = New clsArrayNodos
 
         Dim IDCliente As String
@@ -571,7 +543,7 @@ Public Class clsFacturaElectronica
         Dim rs As New Recordset
         rs.Open(sSQL, bd, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         If Not rs.EOF Then
-            IDCliente = CType(rs.Fields.Item(0).Value, String)
+            IDCliente = rs.Fields.Item(0).Value
             ' An IDCliente of 0 means a general-public invoice: the rfc comes from TBL_FACTURA,
             ' the name is fixed, and no Domicilio node is added. A non-numeric id makes CDbl
             ' throw.
@@ -589,17 +561,16 @@ Public Class clsFacturaElectronica
                 Dim i As Short
                 Dim sval As String
                 Dim sNombre As String
-                Dim sDato As String
                 i = 0
                 Do While (i <= (rs.Fields.Count - 1))
-                    sNombre = CType(rs.Fields.Item(i).Name, String)
-                    sval = CType(rs.Fields.Item(i).Value, String)
+                    sNombre = rs.Fields.Item(i).Name
+                    sval = rs.Fields.Item(i).Value
                     If (sNombre = "rfc") Then
                         ' Spaces inside the RFC are removed, while the blank test below still
                         ' checks the raw value.
                         sval = Replace(sval, " ", "")
                     End If
-                    If (Len(Trim(CType(rs.Fields.Item(i).Value, String))) > 0) Then
+                    If (Len(Trim(rs.Fields.Item(i).Value)) > 0) Then
                         Nodos.Add(sNombre, sval)
                     End If
                     i = (i + 1)
@@ -619,15 +590,13 @@ Public Class clsFacturaElectronica
                     Dim Nodos As clsNNodos
                     Nodos = New clsNNodos
                     Dim i As Short
-                    Dim sval As String
                     Dim sNombre As String
                     Dim sDato As String
                     i = 0
                     Do While (i <= (rs.Fields.Count - 1))
-                        sDato = CType(rs.Fields.Item(7).Name, String)
-                        If (Len(Trim(CType(rs.Fields.Item(i).Value, String))) > 0) Then
-                            sNombre = CType(rs.Fields.Item(i).Name, String)
-                            sDato = CType(rs.Fields.Item(i).Value, String)
+                        If (Len(Trim(rs.Fields.Item(i).Value)) > 0) Then
+                            sNombre = rs.Fields.Item(i).Name
+                            sDato = rs.Fields.Item(i).Value
                             Nodos.Add(sNombre, sDato)
                         End If
                         i = (i + 1)
@@ -645,7 +614,6 @@ Public Class clsFacturaElectronica
 
     Private Sub ReceptorDirecto()
         Dim bd As Connection = Abrir_Conexion()
-        Dim xml As clsGenerarXML = Me.xml
         Dim arrReceptor As clsArrayNodos = New clsArrayNodos
 
         Dim IDCliente As String
@@ -655,7 +623,7 @@ Public Class clsFacturaElectronica
         Dim rs As New Recordset
         rs.Open(sSQL, bd, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         If Not rs.EOF Then
-            IDCliente = CType(rs.Fields.Item(0).Value, String)
+            IDCliente = rs.Fields.Item(0).Value
             If (CDbl(IDCliente) = 0) Then
                 sSQL = "Select RTRIM(rfcCliente) AS rfc,  'PUBLICO EN GENERAL' AS nombre from TBL_FACTURA F where F.idFactura = " & Trim(txtFac)
             Else
@@ -670,15 +638,14 @@ Public Class clsFacturaElectronica
                 Dim i As Short
                 Dim sval As String
                 Dim sNombre As String
-                Dim sDato As String
                 i = 0
                 Do While (i <= (rs.Fields.Count - 1))
-                    sNombre = CType(rs.Fields.Item(i).Name, String)
-                    sval = CType(rs.Fields.Item(i).Value, String)
+                    sNombre = rs.Fields.Item(i).Name
+                    sval = rs.Fields.Item(i).Value
                     If (sNombre = "rfc") Then
                         sval = Replace(sval, " ", "")
                     End If
-                    If (Len(Trim(CType(rs.Fields.Item(i).Value, String))) > 0) Then
+                    If (Len(Trim(rs.Fields.Item(i).Value)) > 0) Then
                         Nodos.Add(sNombre, sval)
                     End If
                     i = (i + 1)
@@ -696,15 +663,13 @@ Public Class clsFacturaElectronica
                     Dim Nodos As clsNNodos
                     Nodos = New clsNNodos
                     Dim i As Short
-                    Dim sval As String
                     Dim sNombre As String
                     Dim sDato As String
                     i = 0
                     Do While (i <= (rs.Fields.Count - 1))
-                        sDato = CType(rs.Fields.Item(7).Name, String)
-                        If (Len(Trim(CType(rs.Fields.Item(i).Value, String))) > 0) Then
-                            sNombre = CType(rs.Fields.Item(i).Name, String)
-                            sDato = CType(rs.Fields.Item(i).Value, String)
+                        If (Len(Trim(rs.Fields.Item(i).Value)) > 0) Then
+                            sNombre = rs.Fields.Item(i).Name
+                            sDato = rs.Fields.Item(i).Value
                             Nodos.Add(sNombre, sDato)
                         End If
                         i = (i + 1)
@@ -720,7 +685,6 @@ Public Class clsFacturaElectronica
 
     Private Sub ConceptosNormal()
         Dim bd As Connection = Abrir_Conexion()
-        Dim xml As clsGenerarXML = Me.xml
         Dim arrConceptos As clsArrayNodos = New clsArrayNodos
 
         ' Each detail row becomes one Concepto with cantidad 1, so valorUnitario equals importe.
@@ -758,7 +722,6 @@ Public Class clsFacturaElectronica
 
     Private Sub ConceptosDirecto()
         Dim bd As Connection = Abrir_Conexion()
-        Dim xml As clsGenerarXML = Me.xml
         Dim arrConceptos As clsArrayNodos = New clsArrayNodos
         Dim sSQL As String = "SELECT 1 AS cantidad, 'Servicio' AS unidad, R.REDACCION AS descripcion, CONVERT(decimal(12, 2), FD.IMPORTE) AS valorUnitario, CONVERT(decimal(12, 2), FD.IMPORTE) AS importe FROM     FACTURAS_DIRECTAS AS FD INNER JOIN REDACCIONES_FACTURACION AS R ON FD.CLAVE = R.CLAVE " & _
                         "WHERE (FD.FACTURA = " & txtFac & ") AND (FD.SERIE = N'" & Replace(txtSerie, "'", "''") & "')"
@@ -773,7 +736,7 @@ Public Class clsFacturaElectronica
                 Dim sNombre As String
                 i = 0
                 Do While (i <= (rs.Fields.Count - 1))
-                    sval = CType(rs.Fields.Item(i).Value, String)
+                    sval = rs.Fields.Item(i).Value
                     sNombre = rs.Fields.Item(i).Name
                     If (Len(Trim(sval)) > 0) Then
                         Nodos.Add(sNombre, sval)
@@ -796,7 +759,6 @@ Public Class clsFacturaElectronica
 
     Private Sub ImpuestosNormal()
         Dim bd As Connection = Abrir_Conexion()
-        Dim xml As clsGenerarXML = Me.xml
         Dim arrImpuestos As clsArrayNodos = New clsArrayNodos
 
         ' tasa comes from the office and importe from the invoice detail, both cast to two
@@ -817,7 +779,6 @@ Public Class clsFacturaElectronica
                 Dim Nodos As clsNNodos
                 Nodos = New clsNNodos
                 Dim i As Short
-                Dim sval As String
                 Dim sNombre As String
                 Dim sDato As String
                 Dim imp As Decimal
@@ -859,7 +820,6 @@ Public Class clsFacturaElectronica
 
     Private Sub ImpuestosDirecto()
         Dim bd As Connection = Abrir_Conexion()
-        Dim xml As clsGenerarXML = Me.xml
         Dim arrImpuestos As clsArrayNodos = New clsArrayNodos
 
         Dim sSQL As String = "SELECT 'IVA' AS impuesto, O.IVA AS tasa, FD.IVA AS importe " & _
@@ -874,7 +834,6 @@ Public Class clsFacturaElectronica
                 Dim Nodos As clsNNodos
                 Nodos = New clsNNodos
                 Dim i As Short
-                Dim sval As String
                 Dim sNombre As String
                 Dim sDato As String
                 Dim imp As Decimal
@@ -882,9 +841,9 @@ Public Class clsFacturaElectronica
 
 
                 For i = 0 To rs.Fields.Count - 1
-                    If (Len(Trim(CType(rs.Fields.Item(i).Value, String))) > 0) Then
-                        sNombre = CType(rs.Fields.Item(i).Name, String)
-                        sDato = CType(rs.Fields.Item(i).Value, String)
+                    If (Len(Trim(rs.Fields.Item(i).Value)) > 0) Then
+                        sNombre = rs.Fields.Item(i).Name
+                        sDato = rs.Fields.Item(i).Value
                         Nodos.Add(sNombre, sDato)
                     End If
 
@@ -917,7 +876,6 @@ Public Class clsFacturaElectronica
 
     Private Sub AddendaNormal()
         Dim bd As Connection = Abrir_Conexion()
-        Dim xml As clsGenerarXML = Me.xml
         Dim arrAddenda As clsArrayNodos = New clsArrayNodos
         Dim var As String
         Dim sSQL As String = "SELECT D.ORDEN as  [numerodeaddendatexto_observaciones],'Observaciones' as nombreaddenda FROM ORDEN_TRABAJO_FACTURACION_DETALLES AS D INNER JOIN ORDEN_TRABAJO_FACTURACION AS F ON D.ORDEN = F.ORDEN INNER JOIN REDACCIONES_FACTURACION AS R ON F.IDREDACCION = R.CLAVE WHERE (D.NO_FACTURA = " & txtFac & ") AND (F.SERIE = N'" & Replace(txtSerie, "'", "''") & "')"
@@ -930,7 +888,6 @@ Public Class clsFacturaElectronica
                 Dim i As Short
 
 
-                Dim sval As String
                 Dim sNombre As String
                 Dim sDato As String
 
@@ -970,24 +927,23 @@ Public Class clsFacturaElectronica
     ''' </summary>
     Private Sub GenerarSello()
         Dim bd As Connection = Abrir_Conexion()
-        Dim xml As clsGenerarXML = Me.xml
         Dim sSQL As String = "SELECT ARCHIVO_CER AS arcCertificado, CONTRASENA AS pwdArcKey, CER AS serieCertificado, KEY_ AS arcKey, ISNULL(ARCHIVO_KEY, '') FROM DATOS_SISTEMA_SAT"
         Dim rs As New Recordset
         rs.Open(sSQL, bd, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
 
         If Not rs.EOF Then
             'Archivo del certificado
-            Cer = Trim(CType(rs.Fields.Item(0).Value, String))
+            Cer = Trim(rs.Fields.Item(0).Value)
 
             'KEY
-            key = Trim(CType(rs.Fields.Item(4).Value, String))
+            key = Trim(rs.Fields.Item(4).Value)
 
             'Contrasena archivo Key
-            pwd = Trim(CType(rs.Fields.Item(1).Value, String))
+            pwd = Trim(rs.Fields.Item(1).Value)
 
             ' SellarCFD takes its arguments by position: certificate file, key password, XSLT
             ' path, certificate number, KEY_, key file.
-            xml.SellarCFD(Trim(CType(rs.Fields.Item(0).Value, String)), Trim(CType(rs.Fields.Item(1).Value, String)), Me.PATH_XSLT, Trim(CType(rs.Fields.Item(2).Value, String)), Trim(CType(rs.Fields.Item(3).Value, String)), Trim(CType(rs.Fields.Item(4).Value, String)))
+            xml.SellarCFD(Trim(rs.Fields.Item(0).Value), Trim(rs.Fields.Item(1).Value), Me.PATH_XSLT, Trim(rs.Fields.Item(2).Value), Trim(rs.Fields.Item(3).Value), Trim(rs.Fields.Item(4).Value))
         Else : MsgBox("Error en los datos del Sello y Certificado del Emisor asegurese que los datos existan", MsgBoxStyle.Critical, "Factura Electronica")
         End If
     End Sub
