@@ -7,10 +7,6 @@ Imports BasedeDatos.SINCRONIZACION
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-#Region "Codigo Fase I"
-
-#End Region
-
 #Region "Botones"
 #End Region
 
