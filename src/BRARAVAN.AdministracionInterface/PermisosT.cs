@@ -47,7 +47,7 @@ namespace BRARAVAN.AdministracionInterface
             int b = 0;
             while (b < ListObjetos.Count)
             {
-                if (ListObjetos[b].ToString() == NombreObjeto)
+                if (ListObjetos[b] == NombreObjeto)
                 {
                     return objPermisos.Eliminar(ListPermisos[i]);
                 }
@@ -70,7 +70,7 @@ namespace BRARAVAN.AdministracionInterface
             int b = 0;
             while (b < ListObjetos.Count)
             {
-                if (ListObjetos[b].ToString() == NombreObjeto)
+                if (ListObjetos[b] == NombreObjeto)
                 {
                     return objPermisos.Ejecutar(ListPermisos[i]);
                 }
@@ -92,7 +92,7 @@ namespace BRARAVAN.AdministracionInterface
             int b = 0;
             while (b < ListObjetos.Count)
             {
-                if (ListObjetos[b].ToString() == NombreObjeto)
+                if (ListObjetos[b] == NombreObjeto)
                 {
                     return objPermisos.Imprimir(ListPermisos[i]);
                 }
@@ -114,7 +114,7 @@ namespace BRARAVAN.AdministracionInterface
             int b = 0;
             while (b < ListObjetos.Count)
             {
-                if (ListObjetos[b].ToString() == NombreObjeto)
+                if (ListObjetos[b] == NombreObjeto)
                 {
                     return objPermisos.Editar(ListPermisos[i]);
                 }
@@ -136,7 +136,7 @@ namespace BRARAVAN.AdministracionInterface
             int b = 0;
             while (b < ListObjetos.Count)
             {
-                if (ListObjetos[b].ToString() == NombreObjeto)
+                if (ListObjetos[b] == NombreObjeto)
                 {
                     return objPermisos.Agregar(ListPermisos[i]);
                 }
