@@ -243,19 +243,19 @@ Public Class clsFacturaElectronica
     ''' </summary>
     Public Function LeerXmlCFDI(ByVal strxml As String, ByVal dir As String) As String()
         Dim certificado As String
-        Dim DataTimbrado As String
+        Dim FechaTimbrado As String
         Dim reader As XmlTextReader = New XmlTextReader(System.Windows.Forms.Application.StartupPath + "\Fact1.xml")
         ' A DTD in the file is skipped instead of making Read throw.
         reader.DtdProcessing = DtdProcessing.Ignore
         Dim sello As String = ""
         certificado = ""
-        ' folio defaults to "0", and DataTimbrado stays Nothing if the stamp has no FechaTimbrado.
+        ' folio defaults to "0", and FechaTimbrado stays Nothing if the stamp has no such attribute.
         Dim folio As String = "0"
         Dim selloSAT As String = ""
         Dim NoCertificado As String = ""
         Dim NoCertificadoSAT As String = ""
         Dim Uuid As String = ""
-        DataTimbrado = Nothing
+        FechaTimbrado = Nothing
         Dim NoCertificadoEmisor As String = ""
         Do While (reader.Read)
             If reader.HasAttributes Then
@@ -282,7 +282,7 @@ Public Class clsFacturaElectronica
                         Uuid = reader.Value
                     End If
                     If (reader.Name = "FechaTimbrado") Then
-                        DataTimbrado = reader.Value
+                        FechaTimbrado = reader.Value
                     End If
                 Loop
             End If
@@ -298,7 +298,7 @@ Public Class clsFacturaElectronica
         datos(5) = selloSAT
         datos(6) = NoCertificadoSAT
         datos(7) = Uuid
-        datos(8) = DataTimbrado
+        datos(8) = FechaTimbrado
         datos(9) = NoCertificado
         datos(10) = selloSAT
         Return datos

@@ -84,8 +84,8 @@ ManejoError:
             For i As Int16 = 0 To rs.Fields.Count - 1
                 ' Blank values are skipped, so they produce no entry in the node rather than an
                 ' empty one.
-                If Len(Trim(CType(rs.Fields(i).Value, String))) > 0 Then
-                    nodo.Add(rs.Fields(i).Name, CType(rs.Fields(i).Value, String))
+                If Len(Trim(rs.Fields(i).Value)) > 0 Then
+                    nodo.Add(rs.Fields(i).Name, rs.Fields(i).Value)
                 End If
             Next
         End If
@@ -108,8 +108,8 @@ ManejoError:
         If rs.EOF = False Then
             nodo = New clsNNodos
             For i As Int16 = 0 To rs.Fields.Count - 1
-                If Len(Trim(CType(rs.Fields(i).Value, String))) > 0 Then
-                    nodo.Add(rs.Fields(i).Name, CType(rs.Fields(i).Value, String))
+                If Len(Trim(rs.Fields(i).Value)) > 0 Then
+                    nodo.Add(rs.Fields(i).Name, rs.Fields(i).Value)
                 End If
             Next
             arrayNodos.Add("Emisor", nodo)
@@ -121,8 +121,8 @@ ManejoError:
         If rs.EOF = False Then
             nodo = New clsNNodos
             For i As Int16 = 0 To rs.Fields.Count - 1
-                If Len(Trim(CType(rs.Fields(i).Value, String))) > 0 Then
-                    nodo.Add(rs.Fields(i).Name, CType(rs.Fields(i).Value, String))
+                If Len(Trim(rs.Fields(i).Value)) > 0 Then
+                    nodo.Add(rs.Fields(i).Name, rs.Fields(i).Value)
                 End If
             Next
             arrayNodos.Add("DomicilioFiscal", nodo)
@@ -171,7 +171,7 @@ ManejoError:
             nodo = New clsNNodos
             For i As Int16 = 0 To rs.Fields.Count - 1
                 If Len(Trim(Convert.ToString(rs.Fields(i).Value))) > 0 Then
-                    nodo.Add(rs.Fields(i).Name, CType(rs.Fields(i).Value, String))
+                    nodo.Add(rs.Fields(i).Name, rs.Fields(i).Value)
                 End If
             Next
             arrayNodos.Add("ExpedidoEn", nodo)
@@ -208,8 +208,8 @@ ManejoError:
             If rs.EOF = False Then
                 nodo = New clsNNodos
                 For i As Int16 = 0 To rs.Fields.Count - 1
-                    If Len(Trim(CType(rs.Fields(i).Value, String))) > 0 Then
-                        nodo.Add(rs.Fields(i).Name, CType(rs.Fields(i).Value, String))
+                    If Len(Trim(rs.Fields(i).Value)) > 0 Then
+                        nodo.Add(rs.Fields(i).Name, rs.Fields(i).Value)
                     End If
                 Next
                 arrayNodos.Add("Receptor", nodo)
@@ -231,8 +231,8 @@ ManejoError:
                 If rs.EOF = False Then
                     nodo = New clsNNodos
                     For i As Int16 = 0 To rs.Fields.Count - 1
-                        If Len(Trim(CType(rs.Fields(i).Value, String))) > 0 Then
-                            nodo.Add(rs.Fields(i).Name, CType(rs.Fields(i).Value, String))
+                        If Len(Trim(rs.Fields(i).Value)) > 0 Then
+                            nodo.Add(rs.Fields(i).Name, rs.Fields(i).Value)
                         End If
                     Next
                     arrayNodos.Add("Domicilio", nodo)
@@ -265,8 +265,8 @@ ManejoError:
             While rs.EOF = False
                 nodo = New clsNNodos
                 For i = 0 To rs.Fields.Count - 1
-                    If Len(Trim(CType(rs.Fields(i).Value, String))) > 0 Then
-                        nodo.Add(rs.Fields(i).Name, CType(rs.Fields(i).Value, String))
+                    If Len(Trim(rs.Fields(i).Value)) > 0 Then
+                        nodo.Add(rs.Fields(i).Name, rs.Fields(i).Value)
                     End If
                 Next
                 arrayNodos.Add("Concepto", nodo)
@@ -314,8 +314,8 @@ ManejoError:
             While rs.EOF = False
                 nodo = New clsNNodos
                 For i = 0 To rs.Fields.Count - 1
-                    If Len(Trim(CType(rs.Fields(i).Value, String))) > 0 Then
-                        nodo.Add(rs.Fields(i).Name, CType(rs.Fields(i).Value, String))
+                    If Len(Trim(rs.Fields(i).Value)) > 0 Then
+                        nodo.Add(rs.Fields(i).Name, rs.Fields(i).Value)
                     End If
                 Next
                 ' Withheld and transferred taxes share one array and are told apart by node name.
@@ -350,8 +350,8 @@ ManejoError:
             While rs.EOF = False
                 nodo = New clsNNodos
                 For i = 0 To rs.Fields.Count - 1
-                    If Len(Trim(CType(rs.Fields(i).Value, String))) > 0 Then
-                        nodo.Add(rs.Fields(i).Name, CType(rs.Fields(i).Value, String))
+                    If Len(Trim(rs.Fields(i).Value)) > 0 Then
+                        nodo.Add(rs.Fields(i).Name, rs.Fields(i).Value)
                     End If
                 Next
                 arrayNodos.Add("Traslado", nodo)
