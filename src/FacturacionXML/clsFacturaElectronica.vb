@@ -369,7 +369,7 @@ ManejoError:
             For i = 0 To 0
                 ' Only the first column is read. Value.ToString turns a null into "", so a missing
                 ' regimen is skipped instead of raising an error as CStr would.
-                If Len(Trim(atributos.Fields(i).Value.ToString.ToCharArray())) > 0 Then
+                If Len(Trim(atributos.Fields(i).Value.ToString)) > 0 Then
                     nodos.Add(atributos.Fields(i).Name, atributos.Fields(i).Value.ToString.Trim)
                 End If
             Next i
@@ -393,7 +393,7 @@ ManejoError:
     ''' </summary>
     Private Sub ReceptorNormal()
 
-        Dim NewDataSet As GenerarXML.clsArrayNodos
+        Dim arrReceptor As GenerarXML.clsArrayNodos
         Dim Cliente As GenerarXML.clsNNodos
         Dim rs As ADODB.Recordset
         Dim sql As String
@@ -401,7 +401,7 @@ ManejoError:
         Dim cveCliente As String
         Dim pais As String
 
-        NewDataSet = New GenerarXML.clsArrayNodos
+        arrReceptor = New GenerarXML.clsArrayNodos
 
         sql = "SELECT OT.IDCLIENTE FROM ORDEN_TRABAJO_FACTURACION AS OTF " + _
                 "INNER JOIN ORDEN_TRABAJO_FACTURACION_DETALLES AS OTFD " + _
@@ -459,7 +459,7 @@ ManejoError:
                     End If
                 Next i
 
-                NewDataSet.Add("Receptor", Cliente)
+                arrReceptor.Add("Receptor", Cliente)
             Else
 
                 MessageBox.Show("Verifique los datos principales del Cliente.", "Factura Eléctronica: Cliente")
@@ -502,7 +502,7 @@ ManejoError:
                         End If
                     Next i
 
-                    NewDataSet.Add("Domicilio", Cliente)
+                    arrReceptor.Add("Domicilio", Cliente)
                 Else
                     MessageBox.Show("Verifique la dirección del Cliente.", "Factura Eléctronica: Cliente")
 
@@ -511,7 +511,7 @@ ManejoError:
 
             ' This runs only when the order row was found, so without it no Receptor node is
             ' created at all.
-            xml.CrearNodoReceptor(NewDataSet)
+            xml.CrearNodoReceptor(arrReceptor)
         End If
 
     End Sub
@@ -521,7 +521,7 @@ ManejoError:
     ''' </summary>
     Private Sub ReceptorDirecto()
 
-        Dim NewDataSet As GenerarXML.clsArrayNodos
+        Dim arrReceptor As GenerarXML.clsArrayNodos
         Dim Cliente As GenerarXML.clsNNodos
         Dim rs As ADODB.Recordset
         Dim sql As String
@@ -529,7 +529,7 @@ ManejoError:
         Dim cveCliente As String
         Dim pais As String
 
-        NewDataSet = New GenerarXML.clsArrayNodos
+        arrReceptor = New GenerarXML.clsArrayNodos
 
         ''Select de facturas directas
         sql = "SELECT IDCLIENTE FROM FACTURAS_DIRECTAS WHERE " + _
@@ -580,7 +580,7 @@ ManejoError:
                     End If
                 Next i
 
-                NewDataSet.Add("Receptor", Cliente)
+                arrReceptor.Add("Receptor", Cliente)
             Else
 
                 MessageBox.Show("Verifique los datos principales del Cliente.", "Factura Eléctronica: Cliente")
@@ -617,7 +617,7 @@ ManejoError:
                         End If
                     Next i
 
-                    NewDataSet.Add("Domicilio", Cliente)
+                    arrReceptor.Add("Domicilio", Cliente)
                 Else
 
                     MessageBox.Show("Verifique la dirección del Cliente.", "Factura Eléctronica: Cliente")
@@ -627,7 +627,7 @@ ManejoError:
 
             ' As in ReceptorNormal, the Receptor node is created only when the invoice row was
             ' found.
-            xml.CrearNodoReceptor(NewDataSet)
+            xml.CrearNodoReceptor(arrReceptor)
         End If
     End Sub
 
@@ -965,7 +965,7 @@ ManejoError:
 
         xslTransform.Load(rutaXSLT)
         ' The transform result is written to the StringWriter and returned as the original string.
-        xslTransform.Transform(DirectCast(myXPathNavigator, IXPathNavigable), DirectCast(Nothing, XsltArgumentList), DirectCast(strCadenaoriginal, TextWriter))
+        xslTransform.Transform(myXPathNavigator, Nothing, strCadenaoriginal)
 
         GetCadenaOriginal = strCadenaoriginal.ToString
 

@@ -518,9 +518,9 @@ Public Class clsFacturaElectronica
             Dim sDato As String
             ' Only the first column, Regimen, is read.
             For i = 0 To 0
-                If (Len(Trim((rs.Fields.Item(i).Value.ToString).ToCharArray)) > 0) Then
+                If (Len(Trim(rs.Fields.Item(i).Value.ToString)) > 0) Then
                     sNombre = rs.Fields.Item(i).Name
-                    sDato = (rs.Fields.Item(i).Value.ToString).Trim
+                    sDato = rs.Fields.Item(i).Value.ToString.Trim
                     Nodos.Add(sNombre, sDato)
                 End If
             Next i
