@@ -9,7 +9,7 @@ Imports MSXML2
 Public Class clsGenerarXML
     Private Const URI_SAT As String = "http://www.sat.gob.mx/cfd/3"
     Private m_xmlDOM As DOMDocument60
-    Private rutaXLST As String
+    Private rutaXSLT As String
     Private ComprobanteXML As IXMLDOMNode
     Private msgError As String
 
@@ -398,30 +398,27 @@ Err_NComplemento:
     End Function
 
     'Sella el CFD
-    Sub SellarCFD(ByRef RutaCert As String, ByRef ClaveSAT As String, ByRef rutaXLST As String, ByRef noCertificado As String, ByRef certificado As String, Optional ByRef RutaKey As String = "")
+    Sub SellarCFD(ByRef RutaCert As String, ByRef ClaveSAT As String, ByRef rutaXSLT As String, ByRef noCertificado As String, ByRef certificado As String, Optional ByRef RutaKey As String = "")
         On Error GoTo ErrorSellar
         ' Sealing is skipped once any error has been recorded. The saved file then carries the
         ' error node instead of a seal.
         If msgError = "" Then
-            Sellar(ComprobanteXML, RutaCert, ClaveSAT, rutaXLST, RutaKey)
+            Sellar(ComprobanteXML, RutaCert, ClaveSAT, rutaXSLT, RutaKey)
         End If
         Exit Sub
 ErrorSellar:
         ErrorAdd("Error al Sellar el Documento")
     End Sub
 
-    Private Sub Sellar(ByRef NodoComprobante As MSXML2.IXMLDOMElement, ByRef RutaCert As String, ByRef ClaveSAT As String, ByRef rutaXLST As String, Optional ByRef RutaKey As String = "")
+    Private Sub Sellar(ByRef NodoComprobante As MSXML2.IXMLDOMElement, ByRef RutaCert As String, ByRef ClaveSAT As String, ByRef rutaXSLT As String, Optional ByRef RutaKey As String = "")
         'Sobrecarga de Sellar y actualiza el archivos siempre y cuando se genere correctamente el sello
         On Error GoTo ErrorSellar
-        Dim cadena As String
-        cadena = "declarar libreria"
         Dim oCertificado As SelloDigital.clsSelloDigital
         Dim cadenao As String
         oCertificado = New SelloDigital.clsSelloDigital
-        cadena = "Obtener serie certificado"
         ' The original string is taken before noCertificado, certificado and sello are set. Moving
         ' those calls above this line would change the signed text.
-        cadenao = oCertificado.GenerarCadenaOriginal(NodoComprobante.xml, rutaXLST)
+        cadenao = oCertificado.GenerarCadenaOriginal(NodoComprobante.xml, rutaXSLT)
         If Trim(RutaKey) = "" Then
             ' Example: "C:\sat\emisor.cer" becomes "C:\sat\emisor.key". Replace is case-sensitive
             ' and replaces every occurrence. Because RutaKey is ByRef, the caller's variable
@@ -429,13 +426,10 @@ ErrorSellar:
             RutaKey = Replace(RutaCert, ".cer", ".key")
         End If
 
-        cadena = "Obtener serie certificado"
         NodoComprobante.setAttribute("noCertificado", oCertificado.ObtenerSerieCert(RutaCert, ClaveSAT))
 
-        cadena = "Obtener certificado"
         NodoComprobante.setAttribute("certificado", oCertificado.ObtenerCertificado(RutaCert))
 
-        cadena = "Sellar con clave : " & ClaveSAT
         NodoComprobante.setAttribute("sello", oCertificado.Sellar(RutaKey, ClaveSAT, cadenao))
 
         Exit Sub

@@ -43,7 +43,7 @@ Module modGeneral
         FormatearSerieCert = X
     End Function
 
-    Public Function GetCadenaOriginal(ByRef xmlCFD As MSXML2.DOMDocument40, ByRef rutaXLST As String) As String
+    Public Function GetCadenaOriginal(ByRef xmlCFD As MSXML2.DOMDocument40, ByRef rutaXSLT As String) As String
         Dim xmlXSLTemplate As MSXML2.XSLTemplate40
         Dim xmlXSL As MSXML2.FreeThreadedDOMDocument40
         Dim xmlCFDCadenaOriginal As MSXML2.DOMDocument40
@@ -57,7 +57,7 @@ Module modGeneral
 
         ' The load is synchronous, so parseError is final when checked below.
         xmlXSL.async = False
-        xmlXSL.load(rutaXLST)
+        xmlXSL.load(rutaXSLT)
 
         ' On either parse error a message box is shown and the function returns Nothing.
         If xmlXSL.parseError.errorCode <> 0 Then
