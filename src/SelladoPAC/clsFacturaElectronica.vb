@@ -38,8 +38,6 @@ Public Class clsFacturaElectronica
     ''' </summary>
     Public Function ConvertirBase64(ByVal Direccion As String) As String
         Return Convert.ToBase64String(System.IO.File.ReadAllBytes(Direccion))
-
-
     End Function
 
     ''' <summary>
@@ -183,7 +181,7 @@ Public Class clsFacturaElectronica
 
         ' This runs before the success check below, so an error text returned by the service is
         ' also stored against id.
-        CFDITA.url(Replace(Replace(response, "SUCCESS: ", ""), "CFDI CREADO EXITOSAMENTE: ", ""), id)
+        CFDITA.url(response, id)
 
 
         ' The only test for success is that the cleaned response starts with http: or https:. Any
@@ -204,9 +202,6 @@ Public Class clsFacturaElectronica
                 CrearXml(sello)
                 ' The copy to ruta is made only when the caller gives one.
                 If ruta <> "" Then File.Copy(Application.StartupPath + "\Fact1.xml", ruta, True)
-
-
-                CFDITA.url(Replace(Replace(response, "SUCCESS: ", ""), "CFDI CREADO EXITOSAMENTE: ", ""), id)
 
                 Dim datos As String()
 
@@ -256,7 +251,6 @@ Public Class clsFacturaElectronica
         Dim NoCertificadoSAT As String = ""
         Dim Uuid As String = ""
         FechaTimbrado = Nothing
-        Dim NoCertificadoEmisor As String = ""
         Do While (reader.Read)
             If reader.HasAttributes Then
                 Do While reader.MoveToNextAttribute
@@ -316,7 +310,7 @@ Public Class clsFacturaElectronica
     End Function
     ''' <summary>
     ''' Rebuilds the saved files and fiscal rows from an address that was already stamped, without
-    ''' resending the invoice. The return value is a second download of the same document.
+    ''' resending the invoice. Returns the downloaded document, or Nothing when the download is empty.
     ''' </summary>
     Public Function RecuperarXML(ByVal response As String, ByVal RutaXML As String, ByVal id As String, ByVal RutaXSLT As String, ByVal cnx As String) As String
 
@@ -348,7 +342,7 @@ Public Class clsFacturaElectronica
             Return Nothing
         End If
 
-        Return Sellado(response)
+        Return Sello
 
     End Function
 
